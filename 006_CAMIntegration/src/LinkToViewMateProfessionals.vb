@@ -1,0 +1,61 @@
+Public Class LinkToViewMateProfessionals
+    Private AC As New TeldeVan.COMConnect.AccessCAM
+    Private CAM As New ViewMateProfessional.ToolClass
+    Private IsFalse As Integer = 0
+    Private intCAMProcessID As Integer = 0
+
+    ''' <summary>
+    ''' Makes sure the tool's process can be activated. After a restart, new automation objects
+    ''' replace the old ones. Failures are swallowed.
+    ''' </summary>
+    Friend Function StartCAM() As ViewMateProfessional.ToolClass
+        CAM.Minimize(IsFalse)
+        intCAMProcessID = CAM.GetProcessID()
+        Try
+            Dim LinkToCAMPro As New LinkToViewMateProfessionals
+            Dim intLinkedProcessId As Integer = LinkToCAMPro.LinkUp(intCAMProcessID)
+            If intLinkedProcessId <> intCAMProcessID Then
+                AC = New TeldeVan.COMConnect.AccessCAM
+                CAM = New ViewMateProfessional.ToolClass
+            End If
+        Catch ex As Exception
+
+        End Try
+
+        Return CAM
+    End Function
+
+    ''' <summary>
+    ''' Returns the given ID if it activates, else the restarted ID, or -1.
+    ''' </summary>
+    Friend Function LinkUp(intDesiredViewMateProfessionalID As Integer) As Integer
+        Dim intProcessID As Integer = -1
+        Try
+            AppActivate(intDesiredViewMateProfessionalID)
+            Return intDesiredViewMateProfessionalID
+        Catch ex As Exception
+            intProcessID = KillViewMateProfessionalAndStartNew(intDesiredViewMateProfessionalID)
+        End Try
+        Try
+            AppActivate(intProcessID)
+        Catch ex As Exception
+
+        End Try
+
+        Return intProcessID
+    End Function
+    Private Function KillViewMateProfessionalAndStartNew(intCAMID As Integer) As Integer
+        Dim intProcessID As Integer = -1
+        Dim p As Process = Process.GetProcessById(intCAMID)
+        Try
+            ' Read the path before Kill, while the module is still readable.
+            Dim cp As String = p.MainModule.FileName
+            p.Kill()
+            Dim pStart As System.Diagnostics.Process = Process.Start(cp)
+            intProcessID = pStart.Id
+        Catch ex As Exception
+
+        End Try
+        Return intProcessID
+    End Function
+End Class

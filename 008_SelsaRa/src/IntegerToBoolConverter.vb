@@ -1,0 +1,32 @@
+Imports System.Globalization
+Imports System.Windows.Data
+
+''' <summary>
+''' Returns True when the bound integer equals the parameter, like a radio button for one option
+''' value.
+''' </summary>
+Public Class IntegerToBoolConverter
+    Implements IValueConverter
+
+    Private bValue As Integer
+    Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
+        bValue = CInt(value)
+
+        ' A parameter written in XAML arrives as text, so "2" converts to 2.
+        Dim paramInt As Integer = CInt(parameter)
+
+        If bValue = paramInt Then
+            Return True
+        Else
+            Return False
+        End If
+
+
+    End Function
+
+    Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
+        ' Whatever the state, the parameter is handed back, so the source takes the parameter's
+        ' value.
+        Return parameter
+    End Function
+End Class
