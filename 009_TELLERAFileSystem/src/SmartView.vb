@@ -125,8 +125,8 @@ Public Class SmartView
     ''' </summary>
     Public Shared Sub LoadLayerState(workingArea As WorkingAreaState, TemplateList As List(Of LayerStruct))
 
-        Dim presentLayersHash As String = Utility.ComputeSha256Hash("{" + String.Join(", ", (From x As LayerStruct In workingArea.LayerList Select x.ToString())) + "}")
-        Dim templateLayersHash As String = Utility.ComputeSha256Hash("{" + String.Join(", ", (From x As LayerStruct In TemplateList Select x.ToString())) + "}")
+        Dim presentLayersHash As String = Utility.ComputeSha256Hash("{" + String.Join(", ", (From x As LayerStruct In workingArea.LayerList Select s = x.ToString())) + "}")
+        Dim templateLayersHash As String = Utility.ComputeSha256Hash("{" + String.Join(", ", (From x As LayerStruct In TemplateList Select s = x.ToString())) + "}")
 
         'Update the current layers visibility and colors based on the template list
 

@@ -1,0 +1,25 @@
+#!/bin/bash
+# Builds BackEnd.sln, then runs every test assembly under tests/ with xunit's net48 console
+# runner under Mono. Exits non-zero when the build or any test fails.
+set -u
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+
+dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
+
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
+runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+
+passed=0; failed=0; status=0
+for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
+    log=$(mktemp)
+    mono "$runner" "$dll" -noshadow 2>&1 | tee "$log"
+    [ "${PIPESTATUS[0]}" -eq 0 ] || status=1
+    read -r t e f s < <(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$log" | tail -1)
+    if [ -z "${t:-}" ]; then status=1; failed=$((failed + 1)); else
+        passed=$((passed + t - f - s)); failed=$((failed + f + e)); fi
+    rm -f "$log"; t=""
+done
+echo "Tests: $passed passed, $failed failed"
+[ "$failed" -eq 0 ] || status=1
+exit $status
