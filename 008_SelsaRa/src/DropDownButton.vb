@@ -8,7 +8,7 @@ Imports System.Windows.Input
 Public Class DropDownButton
     Inherits ItemsControl
 
-    Private Const PART_Popup As String = "PART_Popup"
+    Friend Const PART_Popup As String = "PART_Popup"
 
     Public Shadows Event Click As RoutedEventHandler
 

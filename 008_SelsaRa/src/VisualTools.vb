@@ -164,7 +164,7 @@ Public Class VisualTools
             If WindowsRearrangeUtil.GetCursorPos(ar) Then
 
 
-                Dim ScreenDx = Forms.Screen.FromPoint(New Drawing.Point(ar.X, ar.Y))
+                Dim ScreenDx = Forms.Screen.FromPoint(New System.Drawing.Point(ar.X, ar.Y))
                 screen_X = ScreenDx.WorkingArea.X
                 screen_Y = ScreenDx.WorkingArea.Y
                 screen_Width = ScreenDx.WorkingArea.Width

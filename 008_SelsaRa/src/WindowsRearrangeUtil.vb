@@ -158,7 +158,7 @@ Public Class WindowsRearrangeUtil
     ''' 0,0, inside the primary screen, so the result is True.
     ''' </summary>
     Public Shared Function IsFullyOnAvailableScreen(ByVal wpfElement As Media.Visual, ByVal left As Double, ByVal top As Double, ByVal width As Double, ByVal height As Double) As Boolean
-        Dim elementRect As Drawing.Rectangle = ConvertWpfToDeviceUnits(wpfElement, New Point(left, top), New Size(width, height))
+        Dim elementRect As System.Drawing.Rectangle = ConvertWpfToDeviceUnits(wpfElement, New Point(left, top), New Size(width, height))
 
         ' Check each screen for full enclosure of the element
         For Each screenItem In Forms.Screen.AllScreens
@@ -175,11 +175,11 @@ Public Class WindowsRearrangeUtil
         Return False
     End Function
 
-    Public Shared Function ConvertWpfToDeviceUnits(ByVal wpfElement As Media.Visual, ByVal wpfPoint As Windows.Point, ByVal wpfSize As Windows.Size) As Drawing.Rectangle
+    Public Shared Function ConvertWpfToDeviceUnits(ByVal wpfElement As Media.Visual, ByVal wpfPoint As Windows.Point, ByVal wpfSize As Windows.Size) As System.Drawing.Rectangle
         Dim pixelScale = PresentationSource.FromVisual(wpfElement)
         If pixelScale Is Nothing Then
             ' If the element isn't rendered yet, return an empty rectangle
-            Return New Drawing.Rectangle(0, 0, 0, 0)
+            Return New System.Drawing.Rectangle(0, 0, 0, 0)
         End If
 
 
@@ -192,7 +192,7 @@ Public Class WindowsRearrangeUtil
         Dim deviceElementSize As Point = wpfToDeviceUnits.Transform(New Point(wpfSize.Width, wpfSize.Height))
 
         ' CInt rounds halves to the nearest even integer, so 2.5 becomes 2.
-        Return New Drawing.Rectangle(CInt(deviceCoordinates.X), CInt(deviceCoordinates.Y), CInt(deviceElementSize.X), CInt(deviceElementSize.Y))
+        Return New System.Drawing.Rectangle(CInt(deviceCoordinates.X), CInt(deviceCoordinates.Y), CInt(deviceElementSize.X), CInt(deviceElementSize.Y))
     End Function
 
 
