@@ -10,6 +10,13 @@ dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 
+# The web-services stand-in (stubs/WebServices) serves the tests on port 8731 until the end.
+webdata=$(mktemp -d)
+mono stubs/WebServices/bin/WebServicesHost.exe 8731 "$webdata" >/dev/null 2>&1 &
+webhost=$!
+trap 'kill $webhost 2>/dev/null; rm -rf "$webdata"' EXIT
+for _ in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/8731) 2>/dev/null && break; sleep 0.2; done
+
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
     log=$(mktemp)
