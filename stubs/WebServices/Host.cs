@@ -7,6 +7,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Net;
+using System.Net.Sockets;
+using System.Reflection;
 using System.Text;
 using System.Threading;
 using System.Web;
@@ -35,6 +37,16 @@ namespace WebServicesHost
 
         public override object InitializeLifetimeService() => null;
 
+        // Mono's listener answers "Expect: 100-continue" at once; with Nagle on, each reply then waits
+        // about 35 ms for the client's delayed ACK. The listener keeps its socket private.
+        static void NoDelay(HttpListenerContext context)
+        {
+            const BindingFlags any = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
+            object connection = typeof(HttpListenerContext).GetProperty("Connection", any)?.GetValue(context);
+            if (connection?.GetType().GetField("sock", any)?.GetValue(connection) is Socket socket)
+                socket.NoDelay = true;
+        }
+
         public void Run(int port, string data, string site)
         {
             DataFolder = data;
@@ -46,6 +58,7 @@ namespace WebServicesHost
             while (true)
             {
                 HttpListenerContext context = listener.GetContext();
+                NoDelay(context);
                 ThreadPool.QueueUserWorkItem(_ => HttpRuntime.ProcessRequest(new WorkerRequest(context, site)));
             }
         }
