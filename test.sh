@@ -1,6 +1,7 @@
 #!/bin/bash
 # Builds BackEnd.sln, then runs every test assembly under tests/ with xunit's net48 console
-# runner under Mono. Exits non-zero when the build or any test fails.
+# runner under Mono, each as a child of the host stand-in stubs/bin/ViewMateProfessional (the way
+# the host starts an add-on). Exits non-zero when the build or any test fails.
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
@@ -13,7 +14,7 @@ runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 passed=0; failed=0; status=0
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
     log=$(mktemp)
-    mono "$runner" "$dll" -noshadow 2>&1 | tee "$log"
+    stubs/bin/ViewMateProfessional mono "$runner" "$dll" -noshadow 2>&1 | tee "$log"
     [ "${PIPESTATUS[0]}" -eq 0 ] || status=1
     read -r t e f s < <(sed -n 's/.*Total: \([0-9]*\), Errors: \([0-9]*\), Failed: \([0-9]*\), Skipped: \([0-9]*\).*/\1 \2 \3 \4/p' "$log" | tail -1)
     if [ -z "${t:-}" ]; then status=1; failed=$((failed + 1)); else

@@ -17,7 +17,9 @@ Namespace CAMHost
 
         ''' <summary>The host's process id: the add-on runs as the host's child.</summary>
         Public Function GetProcessID() As Integer Implements ITool.GetProcessID
-            Return 0
+            Return getppid()
         End Function
+
+        Private Declare Function getppid Lib "libc" () As Integer
     End Class
 End Namespace
