@@ -1,0 +1,48 @@
+Imports CustomWidgets
+Imports CustomWidgets.SmartViewDropList.Commands
+Imports CustomWidgets.SmartViewDropList.Models
+Imports Xunit
+
+' J40: the drop-down's rows. WPF does not run under Mono, so the rows are driven the way a
+' button bound to a row command drives them: CanExecute, then Execute with the parameter.
+Public Class RowModelTests
+
+    <Fact>
+    Public Sub ProjectRowCommandRunsOnlyWhereItsCheckAllows()
+        Dim sharedItem As Object = Nothing
+        Dim item As New ProjectViewItem With {.Name = "Top side"}
+        item.ShareCommand = New ActionCommand(Sub(p) sharedItem = p, Function(p) TypeOf p Is ProjectViewItem)
+
+        Assert.False(item.ShareCommand.CanExecute(Nothing))
+        Assert.True(item.ShareCommand.CanExecute(item))
+        item.ShareCommand.Execute(item)
+        Assert.Same(item, sharedItem)
+    End Sub
+
+    <Fact>
+    Public Sub CommandWithoutCheckIsAlwaysEnabled()
+        ' The form and the drop-down build all their commands with Nothing as canExecute.
+        Dim viewed As Object = Nothing
+        Dim item As New GlobalViewItem With {.Name = "Assembly"}
+        item.ViewCommand = New ActionCommand(Sub(p) viewed = p, Nothing)
+
+        Assert.True(item.ViewCommand.CanExecute(Nothing))
+        item.ViewCommand.Execute(item)
+        Assert.Same(item, viewed)
+    End Sub
+
+    <Fact>
+    Public Sub HeaderRowIsTheOnlyHeaderAndShowsNoText()
+        Dim header As New DropDownHeaderItem With {.GroupLabel = "RECENT VIEWS"}
+        Dim project As New ProjectViewItem With {.Name = "Top side"}
+        Dim template As New GlobalViewItem With {.Name = "Assembly"}
+
+        Assert.True(header.IsHeader)
+        Assert.Equal("RECENT VIEWS", header.Name)
+        Assert.Equal(String.Empty, header.ToString())
+        Assert.False(project.IsHeader)
+        Assert.Equal("Top side", project.ToString())
+        Assert.False(template.IsHeader)
+        Assert.Equal("Assembly", template.ToString())
+    End Sub
+End Class
