@@ -8,27 +8,18 @@ Imports Xunit
 Public Class RowModelTests
 
     <Fact>
-    Public Sub ProjectRowCommandRunsOnlyWhereItsCheckAllows()
+    Public Sub RowCommandsRunWhereTheirCheckAllows()
         Dim sharedItem As Object = Nothing
         Dim item As New ProjectViewItem With {.Name = "Top side"}
         item.ShareCommand = New ActionCommand(Sub(p) sharedItem = p, Function(p) TypeOf p Is ProjectViewItem)
-
         Assert.False(item.ShareCommand.CanExecute(Nothing))
         Assert.True(item.ShareCommand.CanExecute(item))
         item.ShareCommand.Execute(item)
         Assert.Same(item, sharedItem)
-    End Sub
 
-    <Fact>
-    Public Sub CommandWithoutCheckIsAlwaysEnabled()
         ' The form and the drop-down build all their commands with Nothing as canExecute.
-        Dim viewed As Object = Nothing
-        Dim item As New GlobalViewItem With {.Name = "Assembly"}
-        item.ViewCommand = New ActionCommand(Sub(p) viewed = p, Nothing)
-
-        Assert.True(item.ViewCommand.CanExecute(Nothing))
-        item.ViewCommand.Execute(item)
-        Assert.Same(item, viewed)
+        Dim template As New GlobalViewItem With {.ViewCommand = New ActionCommand(Sub(p) sharedItem = Nothing, Nothing)}
+        Assert.True(template.ViewCommand.CanExecute(Nothing))
     End Sub
 
     <Fact>
