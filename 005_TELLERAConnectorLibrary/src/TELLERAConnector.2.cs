@@ -28,12 +28,12 @@ namespace TELLERAConnectorLibrary
                 string visibleLayers = GetVisibleLayers();
 
                 /* Crea una nueva capa con componentes dentro del area de PCB */
-                Selection.SelectByIntersectionRegion(CAMObject, layer_top, CurrentModel.SinglePcbArea.X, CurrentModel.SinglePcbArea.Y, CurrentModel.SinglePcbArea.X + CurrentModel.SinglePcbArea.Width, CurrentModel.SinglePcbArea.Y + CurrentModel.SinglePcbArea.Height, CurrentModel.Units);
+                Selection.SelectByIntersectionRegion(CAMObject, layer_top, (double)CurrentModel.SinglePcbArea.X, (double)CurrentModel.SinglePcbArea.Y, (double)(CurrentModel.SinglePcbArea.X + CurrentModel.SinglePcbArea.Width), (double)(CurrentModel.SinglePcbArea.Y + CurrentModel.SinglePcbArea.Height), CurrentModel.Units);
                 // Replicating both the top and the bottom selection into one layer lets a single
                 // selection give the combined extent of both sides.
                 Tool.ReplicateSelected(CAMObject, layer_new);
 
-                Selection.SelectByIntersectionRegion(CAMObject, layer_bottom, CurrentModel.SinglePcbArea.X, CurrentModel.SinglePcbArea.Y, CurrentModel.SinglePcbArea.X + CurrentModel.SinglePcbArea.Width, CurrentModel.SinglePcbArea.Y + CurrentModel.SinglePcbArea.Height, CurrentModel.Units);
+                Selection.SelectByIntersectionRegion(CAMObject, layer_bottom, (double)CurrentModel.SinglePcbArea.X, (double)CurrentModel.SinglePcbArea.Y, (double)(CurrentModel.SinglePcbArea.X + CurrentModel.SinglePcbArea.Width), (double)(CurrentModel.SinglePcbArea.Y + CurrentModel.SinglePcbArea.Height), CurrentModel.Units);
                 Tool.ReplicateSelected(CAMObject, layer_new);
 
                 Layer.SetVisibility(CAMObject, layer_new, true);

@@ -618,6 +618,51 @@ namespace TELLERAConnectorLibrary
         }
 
         /// <summary>
+        /// Rebuilds the visible layers with only the components the working area shows: their
+        /// spots and CAM components are copied from the component layer of their side, as
+        /// ReplicateAllComponentAsVisible copies all of them.
+        /// </summary>
+        public void RepaintOnlyVisibleComponents(WorkingAreaState workingArea)
+        {
+            var visible = new HashSet<string>(workingArea.VisibleComponents.SelectMany(item => Utility.GetIndividualRefDes(item.ReferenceDesignator)));
+            DeleteAllPCBVisibleElements();
+
+            foreach (int side in new[] { 1, -1 })
+            {
+                var components = CurrentModel.SmartComponents.Values.Where(sc => sc.PnpElement.ISide == side && visible.Contains(sc.ReferenceDesignator)).ToList();
+                if (components.Count == 0)
+                    continue;
+
+                int componentLayer = side == 1 ? GetTopComponentLayerNumber() : GetBottomComponentLayerNumber();
+                int visibleLayer = side == 1 ? GetTopVisibleLayerNumber() : GetBottomVisibleLayerNumber();
+                bool isVisible = Layer.IsVisible(CAMObject, componentLayer);
+                Layer.SetVisibility(CAMObject, componentLayer, true);
+                Layer.SetCurrent(CAMObject, componentLayer);
+
+                var spots = components.Where(sc => !sc.IsCAMComponent).ToList();
+                if (spots.Count != 0)
+                {
+                    SelectSpotsFromCurrentLayer(spots);
+                    Tool.ReplicateSelected(CAMObject, visibleLayer);
+                    Selection.Clear(CAMObject);
+                }
+
+                var camComponents = components.Where(sc => sc.IsCAMComponent).ToList();
+                if (camComponents.Count != 0)
+                {
+                    SelectComponentsFromCurrentLayer(camComponents);
+                    Tool.ReplicateSelected(CAMObject, visibleLayer);
+                    Selection.Clear(CAMObject);
+                }
+
+                Layer.SetVisibility(CAMObject, componentLayer, isVisible);
+            }
+
+            PCBVisibleRefDes.Clear();
+            PCBVisibleRefDes.UnionWith(visible.Where(CurrentModel.SmartComponents.ContainsKey));
+        }
+
+        /// <summary>
         /// An element with zero width or length has no box, so the closest item to its centre is
         /// selected. Otherwise, the selection box spans the element. For example, a centre X of 10
         /// with width 4 gives a box from 8 to 12.

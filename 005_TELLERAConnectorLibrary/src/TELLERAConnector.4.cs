@@ -83,7 +83,7 @@ namespace TELLERAConnectorLibrary
                 CAMIntegration.Layer.Delete(CAMObject, tmpLayer, true);
                 CAMIntegration.Layer.SetVisibility(CAMObject, tmpLayer, false);
 
-                if (smartComponent.BomElement.SolderingTech == Constants.SolderingTechs.THT)
+                if (smartComponent.BomElement.SolderingTech == "THT")
                 {
                     // Multiplying ISide by -1 takes the pad layer of the opposite side. There the
                     // same through-hole coordinates are selected, and the positions they return
@@ -146,7 +146,7 @@ namespace TELLERAConnectorLibrary
 
             //Se copian los pads y las trazas al desconocido
 
-            foreach (var smartComp in CurrentModel.SmartComponents.Where(c => c.Value.IsCAMComponent && (c.Value.Id != smartComponent.Id) && c.Value.PnpElement.PartNumber == smartComponent.PnpElement.PartNumber && c.Value.PnpElement.Orientation != smartComponent.PnpElement.Orientation && smartComponent.PnpElement.ISide == c.Value.PnpElement.ISide && c.Value.Pads.FirstOrDefault()?.Count > 0).Select(c => c.Value).ToList())
+            foreach (var smartComp in CurrentModel.SmartComponents.Where(c => c.Value.IsCAMComponent && (c.Value.ReferenceDesignator != smartComponent.ReferenceDesignator) && c.Value.PnpElement.ManufacturerPartNo == smartComponent.PnpElement.ManufacturerPartNo && c.Value.PnpElement.Orientation != smartComponent.PnpElement.Orientation && smartComponent.PnpElement.ISide == c.Value.PnpElement.ISide && c.Value.Pads.FirstOrDefault()?.Count > 0).Select(c => c.Value).ToList())
             {
                 // One empty pad list is made per location, so that Pads[i] lines up with
                 // Locations[i].
@@ -180,7 +180,7 @@ namespace TELLERAConnectorLibrary
 
                 }
 
-                if (smartComp.BomElement.SolderingTech == Constants.SolderingTechs.THT)
+                if (smartComp.BomElement.SolderingTech == "THT")
                 {
                     int tmpPadLayer = this.GetPadComponentLayer(smartComp.PnpElement.ISide * -1); //Si es tht, se seleccionan los pads restantes para sacarles los coordenadas 
 
@@ -304,13 +304,13 @@ namespace TELLERAConnectorLibrary
             try
             {
                 // Any side other than top is handled as bottom here.
-                int refLayer = smartComponent.PnpElement.ISide == (int)Constants.ComponentISides.ISide_TOP ? CurrentModel.LayerNumbers.TopVisible : CurrentModel.LayerNumbers.BottomVisible;
+                int refLayer = smartComponent.PnpElement.ISide == (int)PCBLayer.Side.Top ? CurrentModel.LayerNumbers.TopVisible : CurrentModel.LayerNumbers.BottomVisible;
                 bool origLayerVisibility = CAMIntegration.Layer.IsVisible(CAMObject, refLayer);
 
                 int origPadLayer = this.GetPadComponentLayer(smartComponent.PnpElement.ISide),
                     currentLayer = CAMIntegration.Layer.GetCurrent(CAMObject);
 
-                int destinyLayer = smartComponent.PnpElement.ISide == (int)Constants.ComponentISides.ISide_TOP ? CurrentModel.LayerNumbers.TopHighlight : CurrentModel.LayerNumbers.BottomHighlight;
+                int destinyLayer = smartComponent.PnpElement.ISide == (int)PCBLayer.Side.Top ? CurrentModel.LayerNumbers.TopHighlight : CurrentModel.LayerNumbers.BottomHighlight;
 
                 // Only one component stays highlighted, so earlier highlights are removed first.
                 this.DeleteHighlightedElements();
@@ -496,7 +496,7 @@ namespace TELLERAConnectorLibrary
             // UndiscoveredSpotHeight above each location, written with 8 decimals.
             CAMIntegration.Tool.SetDCode(CAMObject, UNDISCOVERED_SPOT_DCODE);
             CAMIntegration.Selection.SelectOnlyCurrentDCode(CAMObject, true);
-            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Constants.SelectionCriterias.Pads.ToString());
+            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Selection.SelectionCriteria.Pads);
             for (int iComp = 0; iComp < smartComponents.Count; iComp++)
             {
                 if (onlyFirstOcurrence)
@@ -517,11 +517,11 @@ namespace TELLERAConnectorLibrary
 
             // Restores the selection criteria and the D-code filter, so later selections are not
             // limited to spots.
-            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Constants.SelectionCriterias.Any.ToString());
+            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Selection.SelectionCriteria.Any);
             CAMIntegration.Selection.SelectOnlyCurrentDCode(CAMObject, false);
 
             setPadCoord.Clear();
-            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Constants.SelectionCriterias.Text.ToString());
+            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Selection.SelectionCriteria.Text);
             for (int iComp = 0; iComp < smartComponents.Count; iComp++)
             {
                 for (int iPad = 0; iPad < smartComponents[iComp].Locations.Count; iPad++)
@@ -535,7 +535,7 @@ namespace TELLERAConnectorLibrary
             CAMIntegration.Selection.SelectClosestFromMultiplePoints(CAMObject, "Add", string.Join("\n", setPadCoord), false, CurrentModel.Units);
 
             // Leaves the criteria on Any for later callers.
-            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Constants.SelectionCriterias.Any.ToString());
+            CAMIntegration.Selection.SetSelectionCriteria(CAMObject, Selection.SelectionCriteria.Any);
         }
 
         public void AddHighlightElementsOnPCB(HashSet<string> addSet, Action<string, string, string> logCallback = null)
@@ -577,7 +577,7 @@ namespace TELLERAConnectorLibrary
                             botCamComps.Add(item);
                     }
                 }
-                int origPadLayer = this.GetPadComponentLayer((int)Constants.ComponentISides.ISide_TOP),
+                int origPadLayer = this.GetPadComponentLayer((int)PCBLayer.Side.Top),
                     topLayer = CurrentModel.LayerNumbers.TopVisible;
 
                 // A side is skipped entirely, spots included, when it has no pad layer.
@@ -622,7 +622,7 @@ namespace TELLERAConnectorLibrary
                     }
                 }
 
-                origPadLayer = this.GetPadComponentLayer((int)Constants.ComponentISides.ISide_BOT);
+                origPadLayer = this.GetPadComponentLayer((int)PCBLayer.Side.Bottom);
                 int botLayer = CurrentModel.LayerNumbers.BottomVisible;
 
                 if (origPadLayer > 0)

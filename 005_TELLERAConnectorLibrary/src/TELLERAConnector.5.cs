@@ -169,9 +169,9 @@ namespace TELLERAConnectorLibrary
             // giving an X range of 10..60.
             if (zoomOnMasterPCB)
             {
-                Display.ZoomOnRegion(CAMObject, CurrentModel.SinglePcbArea.X, CurrentModel.SinglePcbArea.Y,
-                    CurrentModel.SinglePcbArea.X + CurrentModel.SinglePcbArea.Width,
-                    CurrentModel.SinglePcbArea.Y + CurrentModel.SinglePcbArea.Height, CurrentModel.Units);
+                Display.ZoomOnRegion(CAMObject, (double)CurrentModel.SinglePcbArea.X, (double)CurrentModel.SinglePcbArea.Y,
+                    (double)(CurrentModel.SinglePcbArea.X + CurrentModel.SinglePcbArea.Width),
+                    (double)(CurrentModel.SinglePcbArea.Y + CurrentModel.SinglePcbArea.Height), CurrentModel.Units);
             }
             else
             {
@@ -281,7 +281,7 @@ namespace TELLERAConnectorLibrary
             // All layers are shown because only visible layers are returned by
             // GetVisibleLayerList. The +9 headroom lets the nine helper layers, which may sit
             // above the highest loaded layer, be included in the scan.
-            Layer.VisibilityAllLayers(CAMObject, Layer.Visibility.Show);
+            Layer.VisibilityAllLayers(CAMObject, Layer.Visibility.Visible);
             Dictionary<int, LayerModel> layerInfo = Layer.GetVisibleLayerList(CAMObject, Layer.GetHighestLoadedLayer(CAMObject) + 9).ToDictionary(x => x.Number);
             foreach (LayerModel layer in layerInfo.Values)
             {

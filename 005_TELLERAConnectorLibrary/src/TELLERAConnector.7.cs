@@ -128,6 +128,72 @@ namespace TELLERAConnectorLibrary
         }
 
         /// <summary>
+        /// Picks the element closest to (x, y) and returns it as a pad of RefDes, sized by its
+        /// extents, as ExtractPads4ComponentMPN reads a pad.
+        /// </summary>
+        private PCBElement ExtractPADElementOnXY(string RefDes, double x, double y)
+        {
+            Selection.SelectClosest(CAMObject, "New", x, y, false, false, CurrentModel.Units);
+            var prop = Selection.ExtractPropertiesFromSelected(CAMObject, CurrentModel.Units);
+            return new PCBElement
+            {
+                refDes = RefDes,
+                centerX = prop.CenterX,
+                centerY = prop.CenterY,
+                dCode = prop.DCode,
+                type = prop.Type,
+                layer = int.Parse(prop.Layer),
+                d_width = Math.Abs(Utility.ConvertString2Double(prop.X2) - Utility.ConvertString2Double(prop.X1)),
+                d_lenght = Math.Abs(Utility.ConvertString2Double(prop.Y2) - Utility.ConvertString2Double(prop.Y1))
+            };
+        }
+
+        /// <summary>
+        /// The pads isolated on tmpLayer become the pads of the first location; every location
+        /// gets them at the same offsets, on sourceLayer, as in AddPads2SmartComponent. The
+        /// scratch layer is emptied afterwards.
+        /// </summary>
+        private void BindPadsToComponent(SmartComponent smartComponent, int tmpLayer, int sourceLayer)
+        {
+            Layer.SetVisibility(CAMObject, tmpLayer, true);
+            Layer.SetCurrent(CAMObject, tmpLayer);
+            Selection.SelectLayer(CAMObject, tmpLayer, "New");
+            var padList = new List<PCBElement>();
+            BindSelectedElementsAsComponentPads(Utility.ParseCenterElementLocation(Selection.GetElementSelectedCenter(CAMObject, CurrentModel.Units)), padList, smartComponent.ReferenceDesignator);
+            Selection.Clear(CAMObject);
+            Layer.RestoreLayer(CAMObject, tmpLayer);
+
+            smartComponent.Pads.Clear();
+            foreach (var location in smartComponent.Locations)
+            {
+                smartComponent.Pads.Add(padList.Select(pad => new PCBElement
+                {
+                    refDes = pad.refDes,
+                    centerX = (location.D_LocationX + pad.d_centerX - smartComponent.FirstLocation.D_LocationX).ToString(),
+                    centerY = (location.D_LocationY + pad.d_centerY - smartComponent.FirstLocation.D_LocationY).ToString(),
+                    layer = sourceLayer,
+                    dCode = pad.dCode,
+                    type = pad.type,
+                    d_width = pad.d_width,
+                    d_lenght = pad.d_lenght
+                }).ToList());
+            }
+        }
+
+        /// <summary>
+        /// A pad that another component holds at the same place is marked as a conflict, and so
+        /// is the component.
+        /// </summary>
+        private void CheckPadConflict(SmartComponent smartComponent)
+        {
+            foreach (var pad in smartComponent.AllPads)
+            {
+                pad.hasConflict = CurrentModel.SmartComponents.Values.Any(sc => sc != smartComponent && sc.AllPads.Any(p => Utility.AreSamePadLocation(p, pad)));
+                smartComponent.Conflict |= pad.hasConflict;
+            }
+        }
+
+        /// <summary>
         /// For THT parts, pads on the opposite side under the first pad group's centres are
         /// selected and recorded as excluded. Side -1 times -1 gives the other side.
         /// </summary>
@@ -413,8 +479,8 @@ namespace TELLERAConnectorLibrary
 
                     var props = Selection.ExtractPropertiesFromSelected(CAMObject, CurrentModel.Units);
 
-                    this.CurrentModel.SinglePcbArea.X = Utility.ConvertString2Decimal(props.CenterX) - (gridResult.MasterCell.BoundingBox.Width / 2);
-                    this.CurrentModel.SinglePcbArea.Y = Utility.ConvertString2Decimal(props.CenterY) - (gridResult.MasterCell.BoundingBox.Height / 2);
+                    this.CurrentModel.SinglePcbArea.X = Utility.ConvertString2Decimal(props.CenterX, 6) - (gridResult.MasterCell.BoundingBox.Width / 2);
+                    this.CurrentModel.SinglePcbArea.Y = Utility.ConvertString2Decimal(props.CenterY, 6) - (gridResult.MasterCell.BoundingBox.Height / 2);
                 }
 
                 Selection.Clear(CAMObject);
@@ -446,7 +512,7 @@ namespace TELLERAConnectorLibrary
             // mm, with at most 6.
             return PCBGrid.CalibratePnPLocations(points, realPoints, (decimal)(Utility.MeasurementUnit_ConvertValue(0.5, "mm", this.CurrentModel.Units)),
                 (decimal)(Utility.MeasurementUnit_ConvertValue(10, "mm", this.CurrentModel.Units)),
-                (decimal)(Utility.MeasurementUnit_ConvertValue(0.08, "mm", this.CurrentModel.Units)), maxLimit: 6);
+                (decimal)(Utility.MeasurementUnit_ConvertValue(0.08, "mm", this.CurrentModel.Units)), matchAngleTol: 6);
         }
 
         /// <summary>
@@ -475,8 +541,8 @@ namespace TELLERAConnectorLibrary
                         for (int col = 0; col < CurrentModel.Cols; col++)
                         {
                             var loc = new PCBElementLocation();
-                            loc.X = Utility.ConvertDouble2String(originalX + CurrentModel.OffsetX * col);
-                            loc.Y = Utility.ConvertDouble2String(originalY + CurrentModel.OffsetY * row);
+                            loc.X = Utility.ConvertDouble2String(originalX + CurrentModel.OffsetX * col, 8);
+                            loc.Y = Utility.ConvertDouble2String(originalY + CurrentModel.OffsetY * row, 8);
                             loc.LayerNumber = GetPadComponentLayer(sc.PnpElement.ISide);
                             sc.Locations.Add(loc);
                         }
@@ -720,7 +786,7 @@ namespace TELLERAConnectorLibrary
 
                 // The visible layers are saved before processing so they can be restored at the
                 // end, with both component visible layers added.
-                string currentVisibleLayers = Layer.GetVisibleLayers(this.CAMObject, this.GetHighlightedPadLayerNumber());
+                string currentVisibleLayers = Layer.GetVisibleLayers(CAMObject, this.GetHighlightedPadLayerNumber());
 
                 this.RebuildIndexAlgorithm();
 

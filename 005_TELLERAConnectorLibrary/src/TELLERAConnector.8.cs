@@ -26,7 +26,7 @@ namespace TELLERAConnectorLibrary
 
         private static List<SmartView> GlobalTemplatesSV = new List<SmartView>();
 
-        private static string date = "SECRET_PLACEHOLDER";
+        private static string date = "RWVneXcyYVdQWEJvZDNmZDVWRU94Z0gw";
 
         public void ShowSmartViewDescription(string text)
         {
@@ -572,5 +572,5 @@ namespace TELLERAConnectorLibrary
         }
     }
 
-    public enum PCBEvent { Selection, ComponentsVisibility, Filter }
+    public enum PCBEvent { Selection, ComponentsVisibility, Filter, SELECTION_FAIL_NAME, CHANGE_POSITION_FILE, SELECTION_CUSTOM_N_TERMINAL }
 }

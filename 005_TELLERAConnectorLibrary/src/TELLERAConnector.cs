@@ -510,7 +510,7 @@ namespace TELLERAConnectorLibrary
                 bool isVisible = Layer.IsVisible(CAMObject, sm_layer);
                 try
                 {
-                    Layer.Delete(CAMObject, padLayerNumber);
+                    Layer.Delete(CAMObject, padLayerNumber, false);
                     Layer.SetVisibility(CAMObject, sm_layer, true);
                     Layer.SetCurrent(CAMObject, sm_layer);
                     Display.SetTracesVisibility(CAMObject, false);
@@ -551,7 +551,7 @@ namespace TELLERAConnectorLibrary
                         Selection.DeleteSelected(CAMObject);
                         Layer.MakeOnlyVisible(CAMObject, previous);
                     }
-                    Layer.SetColor(CAMObject, padLayerNumber, LayerProperties.Color.CYAN);
+                    Layer.SetColor(CAMObject, padLayerNumber, (int)Layer.Color.Cyan);
                     Layer.SetName(CAMObject, padLayerNumber, "Pads Pending Identification");
                     Layer.SetTypeName(CAMObject, padLayerNumber, "NFL");
                     if (!isVisible)
@@ -583,7 +583,7 @@ namespace TELLERAConnectorLibrary
                 bool isVisible = Layer.IsVisible(CAMObject, sm_layer);
                 try
                 {
-                    Layer.Delete(CAMObject, padLayerNumber);
+                    Layer.Delete(CAMObject, padLayerNumber, false);
                     Layer.SetVisibility(CAMObject, sm_layer, true);
                     Layer.SetCurrent(CAMObject, sm_layer);
                     Display.SetTracesVisibility(CAMObject, false);
@@ -594,7 +594,7 @@ namespace TELLERAConnectorLibrary
                     Display.SetTracesVisibility(CAMObject, true);
                     Display.SetPolygonsVisibility(CAMObject, true);
                     Layer.SetVisibility(CAMObject, padLayerNumber, true);
-                    Layer.SetColor(CAMObject, padLayerNumber, LayerProperties.Color.CYAN);
+                    Layer.SetColor(CAMObject, padLayerNumber, (int)Layer.Color.Cyan);
                     Layer.SetName(CAMObject, padLayerNumber, component.ReferenceDesignator + " Pads");
                     Layer.SetTypeName(CAMObject, padLayerNumber, "NFL");
                     Layer.SetCurrent(CAMObject, padLayerNumber);
@@ -638,10 +638,10 @@ namespace TELLERAConnectorLibrary
             Layer.Delete(CAMObject, padLayerNumber, true);
             Layer.SetVisibility(CAMObject, padLayerNumber, false);
 
-            Layer.Delete(CAMObject, t_hLayerNumber);
+            Layer.Delete(CAMObject, t_hLayerNumber, false);
             Layer.SetVisibility(CAMObject, t_hLayerNumber, false);
 
-            Layer.Delete(CAMObject, b_hLayerNumber);
+            Layer.Delete(CAMObject, b_hLayerNumber, false);
             Layer.SetVisibility(CAMObject, b_hLayerNumber, false);
 
             ClearHighlightedComponents();

@@ -65,6 +65,9 @@
         Both = 0
         Top = 1
         All = 2
+        Empty = 3
+        Mask = 4
+        Unknown = 5
     End Enum
 
     ''' <summary>
