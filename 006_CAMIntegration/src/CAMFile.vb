@@ -1,4 +1,4 @@
-Imports COMConnect
+Imports TeldeVan.COMConnect
 
 Public Class CAMFile
     ''' <summary>
