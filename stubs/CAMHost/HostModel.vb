@@ -14,10 +14,6 @@ Namespace CAMHost
         Public Color As Integer
         Public Visible As Boolean = True
         Public Negative As Integer = 0
-
-        Public Function Clone() As HostLayer
-            Return DirectCast(MemberwiseClone(), HostLayer)
-        End Function
     End Class
 
     ''' <summary>A pad, trace, text, polygon or component, with its limits in inches.</summary>

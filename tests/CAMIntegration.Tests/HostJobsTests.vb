@@ -3,7 +3,9 @@
 ' share the one host, so they sit in one class (run one after another), and each starts by loading
 ' an empty job.
 Public Class HostJobsTests
+    Implements IDisposable
     Private ReadOnly o As CAMObject = CAMObject.GetInstance()
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "camintegration-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         CAMFile.LoadJob(o, Path.Combine(Path.GetDirectoryName(GetType(HostJobsTests).Assembly.Location), "Empty.job"))
@@ -14,10 +16,14 @@ Public Class HostJobsTests
         Display.SetPolygonsVisibility(o, True)
     End Sub
 
-    Private Shared Function Temp(name As String) As String
-        Dim dir = Path.Combine(Path.GetTempPath(), "camintegration-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Return Path.Combine(dir, name)
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+    End Sub
+
+    Private Function Temp(name As String) As String
+        Dim file = Path.Combine(dir, name)
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        Return file
     End Function
 
     Private Shared Function Describe(layers As List(Of LayerModel)) As String
@@ -40,7 +46,7 @@ Public Class HostJobsTests
         Dim job = Temp("board.job")
         CAMFile.SaveJob(o, job, True)
         Dim saved = Describe(Layer.GetLayerList(o))
-        CAMFile.SaveJob(o, Temp("copy.job"), False)
+        CAMFile.SaveJob(o, Temp("copy/board.job"), False)
         Assert.Equal(Path.GetDirectoryName(job), CAMFile.GetCurrentDirectory(o))
 
         Layer.Delete(o, 1, True)
