@@ -218,184 +218,72 @@ namespace TeldeVan.Comm.WebComm.client.com {
         public string EZPCBFilename { get; set; }
     }
 
-    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestXMLHashCodeCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
+    /// <summary>The results of one asynchronous call, shared by the *CompletedEventArgs classes.</summary>
+    public abstract class CompletedEventArgs<T> : System.ComponentModel.AsyncCompletedEventArgs {
         
-        private object[] results;
+        protected readonly object[] results;
         
-        internal RequestXMLHashCodeCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
+        protected CompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
                 base(exception, cancelled, userState) {
             this.results = results;
         }
         
-        public XMLHashData Result {
+        public T Result {
             get {
                 this.RaiseExceptionIfNecessary();
-                return ((XMLHashData)(this.results[0]));
+                return ((T)(this.results[0]));
             }
         }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestVendorCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal RequestVendorCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public VendorData Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((VendorData)(this.results[0]));
-            }
-        }
+    public partial class RequestXMLHashCodeCompletedEventArgs : CompletedEventArgs<XMLHashData> {
+        internal RequestXMLHashCodeCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestJobV2CompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal RequestJobV2CompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public JobData Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((JobData)(this.results[0]));
-            }
-        }
+    public partial class RequestVendorCompletedEventArgs : CompletedEventArgs<VendorData> {
+        internal RequestVendorCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestEZPCBQuoteVerCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal RequestEZPCBQuoteVerCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public EZPCBVerData Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((EZPCBVerData)(this.results[0]));
-            }
-        }
+    public partial class RequestJobV2CompletedEventArgs : CompletedEventArgs<JobData> {
+        internal RequestJobV2CompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestCurrentRuleSetsV2CompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal RequestCurrentRuleSetsV2CompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public RuleSetData[] Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((RuleSetData[])(this.results[0]));
-            }
-        }
+    public partial class RequestEZPCBQuoteVerCompletedEventArgs : CompletedEventArgs<EZPCBVerData> {
+        internal RequestEZPCBQuoteVerCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestQuoteCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal RequestQuoteCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public string Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((string)(this.results[0]));
-            }
-        }
+    public partial class RequestCurrentRuleSetsV2CompletedEventArgs : CompletedEventArgs<RuleSetData[]> {
+        internal RequestCurrentRuleSetsV2CompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class RequestRuleSetXMLCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal RequestRuleSetXMLCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public string Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((string)(this.results[0]));
-            }
-        }
+    public partial class RequestQuoteCompletedEventArgs : CompletedEventArgs<string> {
+        internal RequestQuoteCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class IsBetaCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal IsBetaCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public bool Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((bool)(this.results[0]));
-            }
-        }
+    public partial class RequestRuleSetXMLCompletedEventArgs : CompletedEventArgs<string> {
+        internal RequestRuleSetXMLCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class IsEZQMFGCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal IsEZQMFGCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public bool Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((bool)(this.results[0]));
-            }
-        }
+    public partial class IsBetaCompletedEventArgs : CompletedEventArgs<bool> {
+        internal IsBetaCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
     }
 
     [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
-    public partial class IsVendorLockCodeCompletedEventArgs : System.ComponentModel.AsyncCompletedEventArgs {
-        
-        private object[] results;
-        
-        internal IsVendorLockCodeCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : 
-                base(exception, cancelled, userState) {
-            this.results = results;
-        }
-        
-        public bool Result {
-            get {
-                this.RaiseExceptionIfNecessary();
-                return ((bool)(this.results[0]));
-            }
-        }
+    public partial class IsEZQMFGCompletedEventArgs : CompletedEventArgs<bool> {
+        internal IsEZQMFGCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
+    }
+
+    [System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.34209")]
+    public partial class IsVendorLockCodeCompletedEventArgs : CompletedEventArgs<bool> {
+        internal IsVendorLockCodeCompletedEventArgs(object[] results, System.Exception exception, bool cancelled, object userState) : base(results, exception, cancelled, userState) { }
         
         public string status {
             get {
