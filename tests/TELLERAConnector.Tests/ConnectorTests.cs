@@ -10,6 +10,20 @@ using Xunit;
 
 namespace TELLERAConnector.Tests
 {
+    /// <summary>The folder of the job for the whole class, removed at its end.</summary>
+    public sealed class JobFolder : IDisposable
+    {
+        public readonly string Dir = Path.Combine(Path.GetTempPath(), "connector-tests-" + Guid.NewGuid().ToString("N"));
+
+        public JobFolder()
+        {
+            Directory.CreateDirectory(Dir);
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "board.job"), Path.Combine(Dir, "board.job"));
+        }
+
+        public void Dispose() => Directory.Delete(Dir, true);
+    }
+
     /// <summary>
     /// Jobs J18-J21 and J25-J29 through TELLERAConnector.GetInstance, as the example add-on joins
     /// it, on the host stand-in (the test runner is the host launcher's child). Each test loads
@@ -17,26 +31,21 @@ namespace TELLERAConnector.Tests
     /// mask, 5 bottom copper, 6 outline, 7 "TopStencil" (found by name only); R1 and C1 have pads
     /// on layers 1 and 2, U1 on layers 4 and 5. The helper layers come next, from layer 8.
     /// </summary>
-    public class ConnectorTests
+    public class ConnectorTests : IClassFixture<JobFolder>
     {
-        private static readonly string Dir = CopyJob();
+        private readonly string Dir;
         private readonly TELLERAConnectorLibrary.TELLERAConnector connector;
         private readonly CAMObject cam;
         private readonly PCBModel model;
 
-        private static string CopyJob()
+        public ConnectorTests(JobFolder folder)
         {
-            string dir = Path.Combine(Path.GetTempPath(), "connector-tests-" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "board.job"), Path.Combine(dir, "board.job"));
-            return dir;
-        }
-
-        public ConnectorTests()
-        {
+            Dir = folder.Dir;
             // The host opens the job before the add-on starts, so the model file goes beside it.
             cam = CAMObject.GetInstance("PCBNavigator");
             CAMFile.LoadJob(cam, Path.Combine(Dir, "board.job"));
+            // As a freshly started host: selections reach every visible layer (the connector
+            // leaves them limited to the current one).
             Layer.OnlyCurrentLayer(cam, false);
             connector = TELLERAConnectorLibrary.TELLERAConnector.GetInstance("PCBNavigator");
             model = new PCBModel { UNDISCOVERED_SPOT_HEIGHT = 10 };
