@@ -690,9 +690,9 @@ namespace TeldeVan.Comm.WebFile
             string fileSizeStr = "";
 
             //File names and paths
-            string fn = args.filename;
+            string fn = args.serverDir + args.filename;
             string dir = args.dir;
-            string fullFilePath = dir + fn;
+            string fullFilePath = dir + args.filename;
 
             //Create needed local variables
             int processingChunk = 0;
@@ -1010,9 +1010,9 @@ namespace TeldeVan.Comm.WebFile
             string fileSizeStr = "";
 
             //File names and paths
-            string fn = args.filename;
+            string fn = args.serverDir + args.filename;
             string dir = args.dir;
-            string fullFilePath = dir + fn;
+            string fullFilePath = dir + args.filename;
 
             //Create needed local variables
             int processingChunk = 0;
@@ -1521,7 +1521,7 @@ namespace TeldeVan.Comm.WebFile
 
             bool status = true;
             if ((hashFileAfterCompletion) && (!cancelTransfer))
-                status = CheckRemoteHash(simpleName, fn);
+                status = CheckRemoteHash(args.serverDir + simpleName, fn);
 
             if (cancelTransfer)
             {
@@ -1778,7 +1778,7 @@ namespace TeldeVan.Comm.WebFile
 
             bool status = true;
             if ((hashFileAfterCompletion) && (!cancelTransfer))
-                status = CheckRemoteHash(simpleName, fn);
+                status = CheckRemoteHash(args.serverDir + simpleName, fn);
 
             if (cancelTransfer)
             {

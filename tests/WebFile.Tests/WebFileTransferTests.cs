@@ -36,21 +36,23 @@ namespace WebFile.Tests
         }
 
         [Fact]
-        public void UploadListDownloadDelete()
+        public void UploadListDownloadDeleteInAServerFolder()
         {
             byte[] bytes = MakeFile(50000); // four chunks of 16 KB
+            string folder = "wf" + name.Substring(0, 8);
             var wft = new WebFileTransfer();
             wft.HashFileAfterCompletion = true;
-            wft.UploadFile(Win(Path.Combine(dir, name)), "");
+            wft.UploadFile(Win(Path.Combine(dir, name)), folder);
 
-            var listed = wft.ListFiles("", false).Single(f => f.filename == name);
+            var listed = wft.ListFiles(folder, false).Single();
+            Assert.Equal(name, listed.filename);
             Assert.Equal("50000", listed.filesize);
 
-            wft.DownloadFile(Win(Path.Combine(dir, "down")), name, "");
+            wft.DownloadFile(Win(Path.Combine(dir, "down")), name, folder);
             Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(dir, "down", name)));
 
-            Assert.True(wft.DeleteFile(name, ""));
-            Assert.DoesNotContain(wft.ListFiles("", false), f => f.filename == name);
+            Assert.True(wft.DeleteFile(name, folder));
+            Assert.Empty(wft.ListFiles(folder, false));
         }
 
         [Fact]
