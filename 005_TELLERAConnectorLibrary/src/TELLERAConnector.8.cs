@@ -561,12 +561,13 @@ namespace TELLERAConnectorLibrary
             CAMIntegration.Display.SetRunningMode(CAMObject, runningMode);
 
             FloatRectangle rect = new FloatRectangle();
-            // X1/Y1 is taken as the minimum corner, and the width and height are the extents
-            // measured from it, at 6 decimal places.
-            rect.X = Utility.ConvertString2Decimal(result.X1, 6);
-            rect.Y = Utility.ConvertString2Decimal(result.Y1, 6);
-            rect.Width = Utility.ConvertString2Decimal(result.X2, 6) - rect.X;
-            rect.Height = Utility.ConvertString2Decimal(result.Y2, 6) - rect.Y;
+            // X2/Y2 is the minimum corner (ExtractPropertiesFromSelected puts the lower-left
+            // limits there), and the width and height are the extents measured from it, at 6
+            // decimal places.
+            rect.X = Utility.ConvertString2Decimal(result.X2, 6);
+            rect.Y = Utility.ConvertString2Decimal(result.Y2, 6);
+            rect.Width = Utility.ConvertString2Decimal(result.X1, 6) - rect.X;
+            rect.Height = Utility.ConvertString2Decimal(result.Y1, 6) - rect.Y;
 
             return rect;
         }
