@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -11,7 +12,8 @@ namespace AddOn
     /// <summary>
     /// The add-on's part, at its shortest: started by the host with a job, it joins the connector
     /// to the host, places a few components, sets up the helper layers, highlights and zooms on
-    /// one, saves the model and prints what the connector computed.
+    /// one, finds the parts' pads and makes them smart, saves the model and prints what the
+    /// connector computed.
     /// </summary>
     internal static class Program
     {
@@ -59,6 +61,12 @@ namespace AddOn
                               " " + connector.GetCurrentModel().Units);
             Console.WriteLine("Part number CAP-100N-0603: " + string.Join(", ", connector.GetSmartComponentsByMpn("CAP-100N-0603").Select(sc => sc.ReferenceDesignator)));
 
+            // Pads found under each part (BOM size around its placement) and the parts made smart.
+            connector.ProcessComponents(new HashSet<string>(connector.GetAllManufacturerPartNo()), false);
+            foreach (SmartComponent sc in connector.GetCurrentModel().SmartComponents.Values)
+                Console.WriteLine("Pads of {0}: {1}{2}", sc.ReferenceDesignator, string.Join(" ", sc.AllPads.Select(p => "(" + p.centerX + ", " + p.centerY + ")")),
+                                  sc.IsCAMComponent ? ", smart" : "");
+
             connector.Save();
             Console.WriteLine("Model saved to " + connector.GetFilePath() + " with " + connector.GetCurrentModel().SmartComponents.Count +
                               " components; its fingerprint is the model's: " + (connector.modelFingerprint == connector.GetSha256FromSerializeModel(connector.GetCurrentModel())));
@@ -71,6 +79,8 @@ namespace AddOn
             sc.BomElement.ReferenceDesignator = refdes;
             sc.BomElement.ManufacturerPartNo = partNumber;
             sc.BomElement.Internal_PN = partNumber;
+            sc.BomElement.Width = "120";
+            sc.BomElement.Lenght = "80";
             sc.PnpElement.ReferenceDesignator = refdes;
             sc.PnpElement.Side = side;
             sc.PnpElement.LocationX = x.ToString(CultureInfo.InvariantCulture);
