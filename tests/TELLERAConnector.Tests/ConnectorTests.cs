@@ -10,7 +10,12 @@ using Xunit;
 
 namespace TELLERAConnector.Tests
 {
-    /// <summary>The folder of the job for the whole class, removed at its end.</summary>
+    /// <summary>The test classes drive the one host and the one connector, whose model file stays
+    /// in the folder of the first job loaded: they run one after another with one job folder.</summary>
+    [CollectionDefinition("Connector")]
+    public class ConnectorCollection : ICollectionFixture<JobFolder> { }
+
+    /// <summary>The folder of the jobs for all the test classes, removed at their end.</summary>
     public sealed class JobFolder : IDisposable
     {
         public readonly string Dir = Path.Combine(Path.GetTempPath(), "connector-tests-" + Guid.NewGuid().ToString("N"));
@@ -22,6 +27,24 @@ namespace TELLERAConnector.Tests
         }
 
         public void Dispose() => Directory.Delete(Dir, true);
+
+        /// <summary>Loads the job into the host, as it opens one before the add-on starts, and
+        /// gives the connector the model and an empty working area.</summary>
+        public static TELLERAConnectorLibrary.TELLERAConnector Start(string job, PCBModel model)
+        {
+            CAMObject cam = CAMObject.GetInstance("PCBNavigator");
+            CAMFile.LoadJob(cam, job);
+            // As a freshly started host: selections reach every visible layer (the connector
+            // leaves them limited to the current one).
+            Layer.OnlyCurrentLayer(cam, false);
+            var connector = TELLERAConnectorLibrary.TELLERAConnector.GetInstance("PCBNavigator");
+            connector.SetCurrentModel(model);
+            connector.CurrentWorkingArea = new WorkingAreaState();
+            connector.CurrentFilterList.Clear();
+            connector.PCBVisibleRefDes.Clear();
+            connector.PCBHightlightedRefDes.Clear();
+            return connector;
+        }
     }
 
     /// <summary>
@@ -31,7 +54,8 @@ namespace TELLERAConnector.Tests
     /// mask, 5 bottom copper, 6 outline, 7 "TopStencil" (found by name only); R1 and C1 have pads
     /// on layers 1 and 2, U1 on layers 4 and 5. The helper layers come next, from layer 8.
     /// </summary>
-    public class ConnectorTests : IClassFixture<JobFolder>
+    [Collection("Connector")]
+    public class ConnectorTests
     {
         private readonly string Dir;
         private readonly TELLERAConnectorLibrary.TELLERAConnector connector;
@@ -42,18 +66,9 @@ namespace TELLERAConnector.Tests
         {
             Dir = folder.Dir;
             // The host opens the job before the add-on starts, so the model file goes beside it.
-            cam = CAMObject.GetInstance("PCBNavigator");
-            CAMFile.LoadJob(cam, Path.Combine(Dir, "board.job"));
-            // As a freshly started host: selections reach every visible layer (the connector
-            // leaves them limited to the current one).
-            Layer.OnlyCurrentLayer(cam, false);
-            connector = TELLERAConnectorLibrary.TELLERAConnector.GetInstance("PCBNavigator");
             model = new PCBModel { UNDISCOVERED_SPOT_HEIGHT = 10 };
-            connector.SetCurrentModel(model);
-            connector.CurrentWorkingArea = new WorkingAreaState();
-            connector.CurrentFilterList.Clear();
-            connector.PCBVisibleRefDes.Clear();
-            connector.PCBHightlightedRefDes.Clear();
+            connector = JobFolder.Start(Path.Combine(Dir, "board.job"), model);
+            cam = connector.GetCAMObject();
             connector.GetTemplateViewList().Clear();
             connector.SwitchLayers2ColorMode();
             File.Delete(connector.GetFilePath());

@@ -8,9 +8,6 @@ using TELLERAConnectorLibrary;
 using TELLERAFileSystem;
 using Xunit;
 
-// Both test classes drive the one host and the one connector.
-[assembly: CollectionBehavior(DisableTestParallelization = true)]
-
 namespace TELLERAConnector.Tests
 {
     /// <summary>
@@ -19,7 +16,8 @@ namespace TELLERAConnector.Tests
     /// R1 (RES-10K, pads 60 mil apart in X), R2 (RES-10K turned 90 degrees), C1 (CAP-100N, pads
     /// apart in Y) and U1 (IC-QFN4, four pads). The parts stand on the first board.
     /// </summary>
-    public class PadJobsTests : IClassFixture<JobFolder>
+    [Collection("Connector")]
+    public class PadJobsTests
     {
         private static readonly (string RefDes, string PartNumber, double X, double Y, double Angle, double[] Pads)[] Parts =
         {
@@ -36,16 +34,9 @@ namespace TELLERAConnector.Tests
 
         public PadJobsTests(JobFolder folder)
         {
-            cam = CAMObject.GetInstance("PCBNavigator");
-            CAMFile.LoadJob(cam, Panel(Path.Combine(folder.Dir, "panel.job")));
-            Layer.OnlyCurrentLayer(cam, false);
-            connector = TELLERAConnectorLibrary.TELLERAConnector.GetInstance("PCBNavigator");
             model = new PCBModel { UNDISCOVERED_SPOT_HEIGHT = 10 };
-            connector.SetCurrentModel(model);
-            connector.CurrentWorkingArea = new WorkingAreaState();
-            connector.CurrentFilterList.Clear();
-            connector.PCBVisibleRefDes.Clear();
-            connector.PCBHightlightedRefDes.Clear();
+            connector = JobFolder.Start(Panel(Path.Combine(folder.Dir, "panel.job")), model);
+            cam = connector.GetCAMObject();
             foreach (var p in Parts)
                 Add(p.RefDes, p.PartNumber, p.X, p.Y, p.Angle);
             connector.RebuildIndexAlgorithm();
