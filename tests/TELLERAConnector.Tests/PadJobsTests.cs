@@ -12,7 +12,7 @@ namespace TELLERAConnector.Tests
 {
     /// <summary>
     /// Jobs J22-J24 on a panel of 2 rows and 3 columns at a 1000 mil pitch, written by Panel():
-    /// layer 1 top copper, 2 top mask (the same pads), 3 bottom mask, 4 outline. Each board holds
+    /// layer 1 top copper, 2 top mask (the same pads), 3 bottom mask (empty), 4 outline. Each board holds
     /// R1 (RES-10K, pads 60 mil apart in X), R2 (RES-10K turned 90 degrees), C1 (CAP-100N, pads
     /// apart in Y) and U1 (IC-QFN4, four pads). The parts stand on the first board.
     /// </summary>
