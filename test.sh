@@ -11,11 +11,17 @@ dotnet build BackEnd.sln -nologo -v q -clp:ErrorsOnly || exit 1
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: *//')
 runner="$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 
+# The WinForms tests need a display: without one, a private Xvfb serves them.
+if [ -z "${DISPLAY:-}" ] && command -v Xvfb >/dev/null; then
+    Xvfb :97 -screen 0 1280x1024x24 >/dev/null 2>&1 &
+    xvfb=$!; export DISPLAY=:97
+fi
+
 # The web-services stand-in (stubs/WebServices) serves the tests on port 8731 until the end.
 webdata=$(mktemp -d)
 mono stubs/WebServices/bin/WebServicesHost.exe 8731 "$webdata" >/dev/null 2>&1 &
 webhost=$!
-trap 'kill $webhost 2>/dev/null; rm -rf "$webdata"' EXIT
+trap 'kill $webhost ${xvfb:-} 2>/dev/null; rm -rf "$webdata"' EXIT
 for _ in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/8731) 2>/dev/null && break; sleep 0.2; done
 
 passed=0; failed=0; status=0
