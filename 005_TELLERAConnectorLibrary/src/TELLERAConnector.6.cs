@@ -768,7 +768,7 @@ namespace TELLERAConnectorLibrary
             {
                 //EDGE CASE - OFF PAD SELECTION, try selecting by pad locations pointer
                 var sm = from c in CurrentModel.SmartComponents
-                         where c.Value.AllPads.Where(pad => pad.centerX == properties.CenterX && pad.centerY == properties.CenterY && pad.dCode == properties.DCode).Count() != 0
+                         where c.Value.AllPads.Where(pad => pad.d_centerX == Utility.ConvertString2Double(properties.CenterX) && pad.d_centerY == Utility.ConvertString2Double(properties.CenterY) && pad.dCode == properties.DCode).Count() != 0
                          select c.Value;
                 
                 List<SmartComponent> matchedSmC = sm.ToList<SmartComponent>();

@@ -91,6 +91,9 @@ namespace TELLERAConnector.Tests
             Assert.Equal(new[] { "300 570", "300 630" }, PadCentres("R2"));
             Assert.All(model.SmartComponents["R2"].Pads[0], p => Assert.Equal(2, p.layer));
             Assert.Empty(model.SmartComponents["C1"].Pads);
+            // A cursor on one of R2's pads finds R2 by the pads it was given.
+            Assert.True(connector.GetSmartComponentFromCursor("300, 630"));
+            Assert.Equal(new[] { "R2" }, connector.PCBHightlightedRefDes);
         }
 
         [Fact]
