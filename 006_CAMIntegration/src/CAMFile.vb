@@ -1,4 +1,4 @@
-Imports TeldeVan.COMConnect
+Imports COMConnect
 
 Public Class CAMFile
     ''' <summary>
