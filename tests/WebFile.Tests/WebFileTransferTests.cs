@@ -18,6 +18,7 @@ namespace WebFile.Tests
         // Local paths are written the Windows way, as the library joins them (MONO_IOMAP maps them).
         readonly string dir = Path.Combine(Path.GetTempPath(), "webfile-" + Guid.NewGuid().ToString("N"));
         readonly string name = Guid.NewGuid().ToString("N") + ".bin";
+        string Folder => "wf" + name.Substring(0, 8); // the server folder of each test
 
         string Win(string path) => path.Replace('/', '\\');
 
@@ -39,20 +40,19 @@ namespace WebFile.Tests
         public void UploadListDownloadDeleteInAServerFolder()
         {
             byte[] bytes = MakeFile(50000); // four chunks of 16 KB
-            string folder = "wf" + name.Substring(0, 8);
             var wft = new WebFileTransfer();
             wft.HashFileAfterCompletion = true;
-            wft.UploadFile(Win(Path.Combine(dir, name)), folder);
+            wft.UploadFile(Win(Path.Combine(dir, name)), Folder);
 
-            var listed = wft.ListFiles(folder, false).Single();
+            var listed = wft.ListFiles(Folder, false).Single();
             Assert.Equal(name, listed.filename);
             Assert.Equal("50000", listed.filesize);
 
-            wft.DownloadFile(Win(Path.Combine(dir, "down")), name, folder);
+            wft.DownloadFile(Win(Path.Combine(dir, "down")), name, Folder);
             Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(dir, "down", name)));
 
-            Assert.True(wft.DeleteFile(name, folder));
-            Assert.Empty(wft.ListFiles(folder, false));
+            Assert.True(wft.DeleteFile(name, Folder));
+            Assert.Empty(wft.ListFiles(Folder, false));
         }
 
         [Fact]
@@ -63,7 +63,8 @@ namespace WebFile.Tests
             OnUiThread(() =>
             {
                 var wft = new WebFileTransfer(null, true);
-                wft.UploadFileAsynch(Win(Path.Combine(dir, name)), "");
+                wft.HashFileAfterCompletion = true;
+                wft.UploadFileAsynch(Win(Path.Combine(dir, name)), Folder);
                 Pump(() => !wft.IsBusy());
 
                 TransferForm form = StartDownloadAndPause(wft, down);
@@ -75,7 +76,7 @@ namespace WebFile.Tests
                 Assert.Equal("&Resume", pause.Text);
                 pause.PerformClick();
                 Pump(() => !wft.IsBusy());
-                wft.DeleteFile(name, "");
+                wft.DeleteFile(name, Folder);
             });
             Assert.Equal(bytes, File.ReadAllBytes(down));
         }
@@ -84,7 +85,7 @@ namespace WebFile.Tests
         public void CancelFromTheFormDeletesThePartialFile()
         {
             MakeFile(50000);
-            new WebFileTransfer().UploadFile(Win(Path.Combine(dir, name)), "");
+            new WebFileTransfer().UploadFile(Win(Path.Combine(dir, name)), Folder);
             string down = Path.Combine(dir, "down", name);
             OnUiThread(() =>
             {
@@ -93,7 +94,7 @@ namespace WebFile.Tests
                 Assert.True(File.Exists(down));
                 form.CancelButton.PerformClick();
                 Pump(() => !wft.IsBusy());
-                wft.DeleteFile(name, "");
+                wft.DeleteFile(name, Folder);
             });
             Assert.False(File.Exists(down));
         }
@@ -120,7 +121,7 @@ namespace WebFile.Tests
         {
             wft.AutoSetChunkSize = false;
             var before = Application.OpenForms.OfType<TransferForm>().ToList();
-            wft.DownloadFileAsynch(Win(Path.Combine(dir, "down")), name, "");
+            wft.DownloadFileAsynch(Win(Path.Combine(dir, "down")), name, Folder);
             TransferForm form = Application.OpenForms.OfType<TransferForm>().Except(before).Single();
             ((Button)form.Controls.Find("btnStop_Resume", true)[0]).PerformClick();
             Pump(() => File.Exists(down));
