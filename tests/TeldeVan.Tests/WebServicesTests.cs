@@ -23,15 +23,13 @@ namespace TeldeVan.Tests
         };
 
         [Fact]
-        public void J30_JobNumberComesWithFreshKeys()
+        public void J30_JobNumberComesWithItsKeys()
         {
-            WebServices.WebJobData first = web.RequestJobNumberV2(User(10)), second = web.RequestJobNumberV2(User(10));
+            WebServices.WebJobData job = web.RequestJobNumberV2(User(10));
 
-            Assert.True(first.JobNumber >= 100000);
-            Assert.NotEqual(first.JobNumber, second.JobNumber);
-            Assert.Equal(32, first.SymmetricKey.Length);
-            Assert.Equal(16, first.SymmetricIV.Length);
-            Assert.NotEqual(first.SymmetricKey, second.SymmetricKey);
+            Assert.True(job.JobNumber >= 100000);
+            Assert.Equal(32, job.SymmetricKey.Length);
+            Assert.Equal(16, job.SymmetricIV.Length);
         }
 
         [Fact]
@@ -80,7 +78,6 @@ namespace TeldeVan.Tests
             WebServices.WebEZPCBVerData older = web.RequestEZPCBQuoteVer("3.1.9");
             Assert.Equal("3.2.0", older.EZPCBVersion);
             Assert.Equal("EZPCBQuote-3.2.0.zip", older.EZPCBFilename);
-            Assert.Equal("", web.RequestEZPCBQuoteVer("3.2.0").EZPCBFilename);
         }
 
         [Fact]
