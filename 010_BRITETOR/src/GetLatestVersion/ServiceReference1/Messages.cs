@@ -13,10 +13,6 @@ namespace GetLatestVersion.ServiceReference1 {
         
         public GetLatestVersionForRequest() {
         }
-        
-        public GetLatestVersionForRequest(GetLatestVersion.ServiceReference1.GetLatestVersionForRequestBody Body) {
-            this.Body = Body;
-        }
     }
     
     [System.Diagnostics.DebuggerStepThroughAttribute()]
@@ -30,10 +26,6 @@ namespace GetLatestVersion.ServiceReference1 {
         
         public GetLatestVersionForResponse() {
         }
-        
-        public GetLatestVersionForResponse(GetLatestVersion.ServiceReference1.GetLatestVersionForResponseBody Body) {
-            this.Body = Body;
-        }
     }
     
     [System.Diagnostics.DebuggerStepThroughAttribute()]
@@ -46,10 +38,6 @@ namespace GetLatestVersion.ServiceReference1 {
         public string GetLatestVersionForResult;
         
         public GetLatestVersionForResponseBody() {
-        }
-        
-        public GetLatestVersionForResponseBody(string GetLatestVersionForResult) {
-            this.GetLatestVersionForResult = GetLatestVersionForResult;
         }
     }
 }
