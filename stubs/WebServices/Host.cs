@@ -117,8 +117,6 @@ namespace WebServicesHost
             return headers.ToArray();
         }
 
-        public override byte[] GetPreloadedEntityBody() => null;
-        public override bool IsEntireEntityBodyIsPreloaded() => false;
         public override int ReadEntityBody(byte[] buffer, int size) => context.Request.InputStream.Read(buffer, 0, size);
         public override int ReadEntityBody(byte[] buffer, int offset, int size) => context.Request.InputStream.Read(buffer, offset, size);
 
