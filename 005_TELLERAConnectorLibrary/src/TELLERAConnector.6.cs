@@ -756,7 +756,7 @@ namespace TELLERAConnectorLibrary
             {
                 //Edge Case - SMT pad without component (Not Identified)
                 var smC = from c in CurrentModel.SmartComponents
-                          where c.Value.FirstLocation.X == properties.CenterX && c.Value.FirstLocation.Y == properties.CenterY
+                          where c.Value.FirstLocation.X == properties.CenterX && c.Value.FirstLocation.Y == properties.Y2
                           select c.Value;
 
                 List<SmartComponent> matchedSmC = smC.ToList<SmartComponent>();

@@ -182,6 +182,9 @@ namespace TELLERAConnector.Tests
             Assert.Equal("", connector.IdentifyComponentFromSelected());
             Assert.Equal(new[] { "C1" }, connector.PCBHightlightedRefDes);
             Assert.Equal("C1", connector.CurrentWorkingArea.HighlightedComponents.Single().ReferenceDesignator);
+            // So is a cursor on a spot, which stands above its location (its lower edge there).
+            Assert.True(connector.GetSmartComponentFromCursor("500, 505"));
+            Assert.Equal(new[] { "R1" }, connector.PCBHightlightedRefDes);
         }
 
         [Fact]
