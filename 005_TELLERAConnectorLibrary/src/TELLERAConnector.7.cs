@@ -142,7 +142,6 @@ namespace TELLERAConnectorLibrary
                 centerY = prop.CenterY,
                 dCode = prop.DCode,
                 type = prop.Type,
-                layer = int.Parse(prop.Layer),
                 d_width = Math.Abs(Utility.ConvertString2Double(prop.X2) - Utility.ConvertString2Double(prop.X1)),
                 d_lenght = Math.Abs(Utility.ConvertString2Double(prop.Y2) - Utility.ConvertString2Double(prop.Y1))
             };
@@ -155,15 +154,12 @@ namespace TELLERAConnectorLibrary
         /// </summary>
         private void BindPadsToComponent(SmartComponent smartComponent, int tmpLayer, int sourceLayer)
         {
-            Layer.SetVisibility(CAMObject, tmpLayer, true);
-            Layer.SetCurrent(CAMObject, tmpLayer);
             Selection.SelectLayer(CAMObject, tmpLayer, "New");
             var padList = new List<PCBElement>();
             BindSelectedElementsAsComponentPads(Utility.ParseCenterElementLocation(Selection.GetElementSelectedCenter(CAMObject, CurrentModel.Units)), padList, smartComponent.ReferenceDesignator);
             Selection.Clear(CAMObject);
             Layer.RestoreLayer(CAMObject, tmpLayer);
 
-            smartComponent.Pads.Clear();
             foreach (var location in smartComponent.Locations)
             {
                 smartComponent.Pads.Add(padList.Select(pad => new PCBElement
