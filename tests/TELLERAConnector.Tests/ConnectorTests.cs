@@ -207,7 +207,8 @@ namespace TELLERAConnector.Tests
 
             // An empty text keeps the banner that is there.
             connector.ShowSmartViewDescription("");
-            Assert.Equal(1, Count(n.ViewDescriptionText));
+            Selection.SelectLayer(cam, n.ViewDescriptionText, "New");
+            Assert.Equal(text.X1, Selection.ExtractPropertiesFromSelected(cam, "mil").X1);
         }
 
         [Fact]
@@ -284,8 +285,13 @@ namespace TELLERAConnector.Tests
         {
             PCBLayer n = SetUpBoard();
             int pads = n.HighlightedPad;
+            // R1 is identified: only C1's two pads on the top mask are pending. Selections are
+            // limited to the current layer, as the connector leaves them after finding pads.
+            Layer.OnlyCurrentLayer(cam, true);
+            model.SmartComponents["R1"].IsCAMComponent = true;
+            model.SmartComponents["R1"].Pads.Add(new List<PCBElement> { new PCBElement { centerX = "470", centerY = "500" }, new PCBElement { centerX = "530", centerY = "500" } });
             connector.ShowCyanUnidentifiedPads(1);
-            Assert.Equal(4, Count(pads));
+            Assert.Equal(2, Count(pads));
             Assert.Equal((int)Layer.Color.Cyan, Layer.GetColor(cam, pads));
             Assert.Equal("Pads Pending Identification", Layer.GetName(cam, pads));
 
