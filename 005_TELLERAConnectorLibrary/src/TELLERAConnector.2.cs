@@ -826,11 +826,11 @@ namespace TELLERAConnectorLibrary
 
             string[] curCenter = Display.GetViewCenter(CAMObject, CurrentModel.Units);
 
-            // The pad radius is half the spot height.
+            // The pad is inserted half the spot height above (x, y).
             Tool.InsertPad(CAMObject, UNDISCOVERED_SPOT_DCODE, x, y, 0.0, spotHeight / 2.0, CurrentModel.Units);
             if (replicationLayer > 0)
             {
-                // The pad is picked by the point at its top edge, (x, y + height/2), to select it
+                // The pad is picked at its centre, (x, y + height/2), to select it
                 // for replication.
                 Selection.SelectClosest(CAMObject, "New", x, y + spotHeight / 2.0, false, false, CurrentModel.Units);
                 Tool.ReplicateSelected(CAMObject, replicationLayer);
