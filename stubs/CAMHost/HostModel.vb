@@ -64,7 +64,6 @@ Namespace CAMHost
         Public Shared Selected As New HashSet(Of HostElement)
         Public Shared CurrentLayer As Integer = 1
         Public Shared CurrentDCode As Integer = 10
-        Public Shared DCodeShapes As New Dictionary(Of Integer, String)
         Public Shared DCodeSizes As New Dictionary(Of Integer, Double())
         Public Shared TextParameters As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Public Shared Units As String = "inch"

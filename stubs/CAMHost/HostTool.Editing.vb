@@ -15,17 +15,15 @@ Namespace CAMHost
             End Set
         End Property
 
+        ''' <summary>The model keeps no D code shapes, only the sizes BuildCustomFromFrame gives.</summary>
         Public WriteOnly Property DCodeShapeAndAngle(dCode As Integer) As String
             Set(value As String)
-                HostModel.DCodeShapes(dCode) = value
             End Set
         End Property
 
-        Private Shared _crosshairDragged As Boolean
-
+        ''' <summary>The stand-in has no crosshair to drag.</summary>
         Public WriteOnly Property CrosshairDragged As Boolean
             Set(value As Boolean)
-                _crosshairDragged = value
             End Set
         End Property
 
@@ -181,7 +179,6 @@ Namespace CAMHost
             If Not HostModel.FrameVisible Then Return 0
             Dim f = HostModel.Frame
             HostModel.DCodeSizes(dCode) = {f(2) - f(0), f(3) - f(1)}
-            HostModel.DCodeShapes(dCode) = "Custom"
             HostModel.Frame = Nothing
             HostModel.FrameVisible = False
             Return 1

@@ -33,10 +33,8 @@ Namespace CAMHost
             End Set
         End Property
 
-        Private Shared _selectionTool As Boolean
-
+        ''' <summary>The stand-in has no interactive selection tool to turn on or off.</summary>
         Public Sub SetSelectionToolState(enabled As Boolean)
-            _selectionTool = enabled
         End Sub
 
         Public Sub ClearSelection()

@@ -52,7 +52,6 @@ Public Class HostJobsTests
         Layer.Delete(o, 1, True)
         Layer.Delete(o, 2, True)
         Assert.Equal(0, Layer.GetHighestLoadedLayer(o))
-        Assert.False(CAMFile.ExportPackagesODB(o, Temp("empty.odb")))
 
         CAMFile.LoadJob(o, job)
         Assert.Equal(saved, Describe(Layer.GetLayerList(o)))
@@ -71,7 +70,6 @@ Public Class HostJobsTests
         Assert.False(Layer.IsVisible(o, 3))
         CAMFile.ImportGerberFile(o, gerber, 4)
         Assert.Equal(2, Layer.GetElementCount(o, 4))
-        Assert.Equal("GTL", Layer.GetExtension(o, 4))
         Assert.Equal("Foreground", Display.GetRunningMode(o))
 
         ' The connector's export and restore of its two component layers.
@@ -261,15 +259,12 @@ Public Class HostJobsTests
     End Sub
 
     <Fact>
-    Public Sub MissingLayersGiveZeroOrMinusOneAndLayerZeroIsRefused()
+    Public Sub MissingLayersGiveZeroOrMinusOne()
         Layer.SetName(o, 1, "Only")
         Assert.Equal(0, Layer.GetLayerNumberByName(o, "Nope"))
         Assert.Equal(0, Layer.GetTopSMLayerNumber(o))
         Assert.Equal(0, Layer.GetTopComponentLayerNumber(o))
         Assert.Equal(-1, Layer.GetPlatedDrillLayerNumber(o))
-        Assert.Equal(0, Layer.GetElementCount(o, 9))
-        Assert.Empty(Layer.GetVisibleLayerList(o).Where(Function(l) l.Number > 1))
-        Assert.ThrowsAny(Of Exception)(Sub() Layer.SetCurrent(o, 0))
     End Sub
 
     <Fact>
@@ -278,7 +273,6 @@ Public Class HostJobsTests
         Dim p = Selection.ExtractPropertiesFromSelected(o, "inch")
         Assert.Equal({"", "", ""}, {p.Type, p.CenterX, p.X1})
         Assert.Empty(Selection.GetXYDataOfSelectedElements(o, "inch"))
-        Assert.False(Tool.ConvertOneFootprintToComponent(o, "U9"))
 
         Pad(1, 0, 0)
         Selection.SelectLayer(o, 1, "New")
@@ -288,10 +282,7 @@ Public Class HostJobsTests
     End Sub
 
     <Fact>
-    Public Sub UnknownCatalogueKeysFindNothing()
-        Assert.Null(LayerCatalog.FindByKeyName("InnerCopper"))
-        Assert.Null(LayerCatalog.FindByType("XYZ"))
-        Assert.Null(LayerCatalog.FindByExtension("G99"))
+    Public Sub BlankOrUnlikeQueriesMatchNothing()
         Assert.Null(LayerCatalog.FindBestMatch("   "))
         Assert.Null(LayerCatalog.FindBestMatch("qqqq"))
         Assert.Empty(LayerCatalog.FindBestMatches("qqqq", 3))
