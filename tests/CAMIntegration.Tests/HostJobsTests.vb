@@ -282,10 +282,11 @@ Public Class HostJobsTests
     End Sub
 
     <Fact>
-    Public Sub BlankOrUnlikeQueriesMatchNothing()
+    Public Sub BlankQueriesMatchNothingAndLikenessKeepsToItsThresholds()
         Assert.Null(LayerCatalog.FindBestMatch("   "))
-        Assert.Null(LayerCatalog.FindBestMatch("qqqq"))
-        Assert.Empty(LayerCatalog.FindBestMatches("qqqq", 3))
+        ' "Inner Copper" is 0.58 like "Top Copper": under FindBestMatch's 0.6, over FindBestMatches' 0.5.
+        Assert.Null(LayerCatalog.FindBestMatch("Inner Copper"))
+        Assert.Equal({"TopCopper", "BottomCopper"}, LayerCatalog.FindBestMatches("Inner Copper", 3).Select(Function(d) d.KeyName))
     End Sub
 
     <Fact>
