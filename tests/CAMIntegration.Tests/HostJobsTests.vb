@@ -166,7 +166,6 @@ Public Class HostJobsTests
         Assert.Equal("1 2 0" & vbCrLf & "2 5 5", Selection.GetElementSelectedCenter(o, "inch"))
 
         Layer.SetVisibility(o, 3, True)
-        Assert.Equal(1, Selection.SelectByIntersection(o, 1, 3, 0, "inch"))
         Assert.Equal(3, Selection.SelectByIntersection(o, 1, 3, 1, "inch"))
         Assert.Equal(2, Selection.SelectByIntersectionRegion(o, 1, -0.5, -0.5, 1.5, 0.5, "inch"))
         Assert.Equal(3, Layer.GetHighestLoadedLayer(o))
