@@ -6,7 +6,7 @@ using Xunit;
 namespace CAMServer.Tests
 {
     // J2. ./test.sh runs this assembly as a child of stubs/bin/ViewMateProfessional, the way the
-    // host starts an add-on; the refusal runs CAMServer.Probe in a process of its own.
+    // host starts an add-on; the refusals run CAMServer.Probe in a process of their own.
     public class AttachTests
     {
         static readonly string Here = Path.GetDirectoryName(typeof(AttachTests).Assembly.Location);
@@ -28,11 +28,15 @@ namespace CAMServer.Tests
             Assert.Same(attach, CAMAttach.GetInstance(Addon.LayerOrganizer));
         }
 
-        [Fact]
-        public void RefusesAProductThatDoesNotAllowTheAddon()
+        [Theory]
+        [InlineData("ViewMate")] // a product that doesn't allow the add-on
+        [InlineData(null)]       // no CAM program as parent
+        public void RefusesAnotherParent(string host)
         {
             var probe = Path.Combine(Here, "CAMServer.Probe.exe");
-            var start = new ProcessStartInfo(Path.Combine(Here, "../../../../../stubs/bin/ViewMate"), "mono \"" + probe + "\" PCBNavigator");
+            var start = host == null
+                ? new ProcessStartInfo("mono", "\"" + probe + "\" PCBNavigator")
+                : new ProcessStartInfo(Path.Combine(Here, "../../../../../stubs/bin", host), "mono \"" + probe + "\" PCBNavigator");
             start.UseShellExecute = false;
             start.RedirectStandardOutput = true;
             using (var p = Process.Start(start))
