@@ -1,6 +1,5 @@
 ''' <summary>
-''' ICommand over delegates. Without a canExecute the command can always run; CanExecuteChanged
-''' follows CommandManager.RequerySuggested.
+''' ICommand over delegates. Without a canExecute the command can always run.
 ''' </summary>
 Public Class RelayCommand
     Inherits RelayCommand(Of Object)
@@ -21,16 +20,7 @@ Public Class RelayCommand(Of T)
         _canExecute = canExecute
     End Sub
 
-    Public Custom Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
-        AddHandler(value As EventHandler)
-            AddHandler CommandManager.RequerySuggested, value
-        End AddHandler
-        RemoveHandler(value As EventHandler)
-            RemoveHandler CommandManager.RequerySuggested, value
-        End RemoveHandler
-        RaiseEvent(sender As Object, e As EventArgs)
-        End RaiseEvent
-    End Event
+    Public Event CanExecuteChanged As EventHandler Implements ICommand.CanExecuteChanged
 
     Public Function CanExecute(parameter As Object) As Boolean Implements ICommand.CanExecute
         Return _canExecute Is Nothing OrElse _canExecute(CType(parameter, T))

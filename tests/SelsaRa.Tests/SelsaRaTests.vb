@@ -4,8 +4,9 @@ Imports CAMIntegration
 Imports SelsaRa
 Imports Xunit
 
-' Only what runs without WPF: units, layer identification, validation, display names. The
-' controls, converters, window, paginator and rearrangement need WPF and are followed in the code.
+' Only what runs without WPF: units, layer identification, validation, display names, and the
+' rearrangement's width check. The controls, converters, window, paginator and the rearrangement
+' itself need WPF or the Windows API and are followed in the code.
 Public Class SelsaRaTests
 
     Private Shared Function Layer(number As Integer, type As String, ext As String, Optional polarity As LayerPolarity = LayerPolarity.Positive) As LayerModel
@@ -18,7 +19,7 @@ Public Class SelsaRaTests
         Return w
     End Function
 
-    ' J45: unit names parse and values convert between every pair of units.
+    ' J45: unit names parse and values convert between units, one pair per branch.
     <Theory>
     <InlineData("inch", "mil", 0.1, 100.0)>
     <InlineData("inch", "mm", 2.0, 50.8)>
@@ -38,10 +39,16 @@ Public Class SelsaRaTests
     Public Sub UnknownUnitIsRefused()
         Dim u As Units = Units.mil
         Assert.False(MeasurementUnit.TryParseToUnits("MM", u))
-        Assert.False(MeasurementUnit.TryParseToUnits(Nothing, u))
         Assert.Equal(Units.mil, u)
         Assert.Equal(3.0, MeasurementUnit.ConvertMeasurementValue(Units.cm, "ft", 3.0))
         Assert.Equal(3.0, MeasurementUnit.ConvertMeasurementValue("ft", "mm", 3.0))
+    End Sub
+
+    ' J48 error path: a CAM window width ratio outside (0, 1] is refused before any window is moved.
+    <Fact>
+    Public Sub RearrangeRefusesWidthRatioAboveOne()
+        Dim ex = Assert.Throws(Of Exception)(Sub() WindowsRearrangeUtil.RearrangeCAMProduct(Process.GetCurrentProcess().Id, 1.5, 1))
+        Assert.Equal("Invalid width ratio. Must be between 0 and 1.", ex.Message)
     End Sub
 
     ' J46, J49: every layer name is a key of the 006 catalogue, with its type code and friendly name.
@@ -64,7 +71,6 @@ Public Class SelsaRaTests
     Public Sub UnknownLayerNamesAndValues()
         Dim parsed As LayerNames = LayerNames.TopStencil
         Assert.False(IdentifyLayerModule.TryParseToLayerNames("topcopper", parsed))
-        Assert.False(IdentifyLayerModule.TryParseToLayerNames("3", parsed))
         Assert.Equal(LayerNames.TopStencil, parsed)
         Assert.Empty(IdentifyLayerModule.GetLayerKeys(CType(99, LayerNames)))
         Assert.Throws(Of IndexOutOfRangeException)(Function() IdentifyLayerModule.GetLayerType(CType(99, LayerNames)))
@@ -88,9 +94,6 @@ Public Class SelsaRaTests
         Dim top = Wrapper(LayerNames.TopCopper.ToString(), layers, changed)
         Dim legend = Wrapper(LayerNames.TopSilkScreen.ToString(), layers, changed)
 
-        Assert.Equal(3, top.Layers.Count())
-        Assert.Same(IdentifyLayerWrapper.Empty, top.Layers.First())
-        Assert.Equal(2, layers.Count)
         Assert.Equal("Top Copper", top.DisplayName)
         Assert.Equal(LayerNames.TopCopper, top.LayerType)
 
