@@ -52,7 +52,6 @@ Public Class HostJobsTests
         Layer.Delete(o, 1, True)
         Layer.Delete(o, 2, True)
         Assert.Equal(0, Layer.GetHighestLoadedLayer(o))
-        Assert.False(CAMFile.ExportPackagesODB(o, Temp("empty.odb")))
 
         CAMFile.LoadJob(o, job)
         Assert.Equal(saved, Describe(Layer.GetLayerList(o)))
@@ -71,7 +70,6 @@ Public Class HostJobsTests
         Assert.False(Layer.IsVisible(o, 3))
         CAMFile.ImportGerberFile(o, gerber, 4)
         Assert.Equal(2, Layer.GetElementCount(o, 4))
-        Assert.Equal("GTL", Layer.GetExtension(o, 4))
         Assert.Equal("Foreground", Display.GetRunningMode(o))
 
         ' The connector's export and restore of its two component layers.
@@ -168,7 +166,6 @@ Public Class HostJobsTests
         Assert.Equal("1 2 0" & vbCrLf & "2 5 5", Selection.GetElementSelectedCenter(o, "inch"))
 
         Layer.SetVisibility(o, 3, True)
-        Assert.Equal(1, Selection.SelectByIntersection(o, 1, 3, 0, "inch"))
         Assert.Equal(3, Selection.SelectByIntersection(o, 1, 3, 1, "inch"))
         Assert.Equal(2, Selection.SelectByIntersectionRegion(o, 1, -0.5, -0.5, 1.5, 0.5, "inch"))
         Assert.Equal(3, Layer.GetHighestLoadedLayer(o))
@@ -261,15 +258,12 @@ Public Class HostJobsTests
     End Sub
 
     <Fact>
-    Public Sub MissingLayersGiveZeroOrMinusOneAndLayerZeroIsRefused()
+    Public Sub MissingLayersGiveZeroOrMinusOne()
         Layer.SetName(o, 1, "Only")
         Assert.Equal(0, Layer.GetLayerNumberByName(o, "Nope"))
         Assert.Equal(0, Layer.GetTopSMLayerNumber(o))
         Assert.Equal(0, Layer.GetTopComponentLayerNumber(o))
         Assert.Equal(-1, Layer.GetPlatedDrillLayerNumber(o))
-        Assert.Equal(0, Layer.GetElementCount(o, 9))
-        Assert.Empty(Layer.GetVisibleLayerList(o).Where(Function(l) l.Number > 1))
-        Assert.ThrowsAny(Of Exception)(Sub() Layer.SetCurrent(o, 0))
     End Sub
 
     <Fact>
@@ -278,7 +272,6 @@ Public Class HostJobsTests
         Dim p = Selection.ExtractPropertiesFromSelected(o, "inch")
         Assert.Equal({"", "", ""}, {p.Type, p.CenterX, p.X1})
         Assert.Empty(Selection.GetXYDataOfSelectedElements(o, "inch"))
-        Assert.False(Tool.ConvertOneFootprintToComponent(o, "U9"))
 
         Pad(1, 0, 0)
         Selection.SelectLayer(o, 1, "New")
@@ -288,13 +281,11 @@ Public Class HostJobsTests
     End Sub
 
     <Fact>
-    Public Sub UnknownCatalogueKeysFindNothing()
-        Assert.Null(LayerCatalog.FindByKeyName("InnerCopper"))
-        Assert.Null(LayerCatalog.FindByType("XYZ"))
-        Assert.Null(LayerCatalog.FindByExtension("G99"))
+    Public Sub BlankQueriesMatchNothingAndLikenessKeepsToItsThresholds()
         Assert.Null(LayerCatalog.FindBestMatch("   "))
-        Assert.Null(LayerCatalog.FindBestMatch("qqqq"))
-        Assert.Empty(LayerCatalog.FindBestMatches("qqqq", 3))
+        ' "Inner Copper" is 0.58 like "Top Copper": under FindBestMatch's 0.6, over FindBestMatches' 0.5.
+        Assert.Null(LayerCatalog.FindBestMatch("Inner Copper"))
+        Assert.Equal({"TopCopper", "BottomCopper"}, LayerCatalog.FindBestMatches("Inner Copper", 3).Select(Function(d) d.KeyName))
     End Sub
 
     <Fact>

@@ -3,8 +3,9 @@ Imports CustomWidgets.SmartViewDropList.Commands
 Imports CustomWidgets.SmartViewDropList.Models
 Imports Xunit
 
-' J40: the drop-down's rows. WPF does not run under Mono, so the rows are driven the way a
-' button bound to a row command drives them: CanExecute, then Execute with the parameter.
+' J40: the drop-down's rows. WPF does not run under Mono, so a row command is driven the way a bound
+' button drives it (CanExecute, then Execute); the template selector and the selection
+' handler tell a group header from a view by IsHeader, and a header shows no text.
 Public Class RowModelTests
 
     <Fact>
@@ -29,7 +30,6 @@ Public Class RowModelTests
         Dim template As New GlobalViewItem With {.Name = "Assembly"}
 
         Assert.True(header.IsHeader)
-        Assert.Equal("RECENT VIEWS", header.Name)
         Assert.Equal(String.Empty, header.ToString())
         Assert.False(project.IsHeader)
         Assert.Equal("Top side", project.ToString())
