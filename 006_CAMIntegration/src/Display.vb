@@ -35,7 +35,7 @@ Public Class Display
     ''' Runs the following commands in background, with no progress dialogs.
     ''' </summary>
     Public Shared Sub RunBackground(o As CAMObject)
-        o.CAM.RunningMode = "Background"
+        SetRunningMode(o, "Background")
     End Sub
 
     ''' <summary>

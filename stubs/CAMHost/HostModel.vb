@@ -135,11 +135,16 @@ Namespace CAMHost
             Return l
         End Function
 
+        ''' <summary>The palette index a layer never set has: its number, taken round 1 to 15.</summary>
+        Public Shared Function DefaultColor(layerNumber As Integer) As Integer
+            Return ((layerNumber - 1) Mod 15) + 1
+        End Function
+
         ''' <summary>The layer's settings, created on first use with the colour of its number.</summary>
         Public Shared Function GetLayer(layerNumber As Integer) As HostLayer
             Dim l = Find(layerNumber)
             If l Is Nothing Then
-                l = New HostLayer With {.Color = ((layerNumber - 1) Mod 15) + 1}
+                l = New HostLayer With {.Color = DefaultColor(layerNumber)}
                 Layers(layerNumber) = l
             End If
             Return l
@@ -201,6 +206,16 @@ Namespace CAMHost
             Return Elements.Where(Function(e) Selected.Contains(e)).ToList()
         End Function
 
+        ''' <summary>Adds copies of the elements on the destination layer.</summary>
+        Public Shared Sub CopyToLayer(source As IEnumerable(Of HostElement), destinationLayer As Integer)
+            GetLayer(destinationLayer)
+            For Each e In source
+                Dim c = e.Clone()
+                c.Layer = destinationLayer
+                Elements.Add(c)
+            Next
+        End Sub
+
         Public Shared Sub Remove(victims As IEnumerable(Of HostElement))
             Dim gone As New HashSet(Of HostElement)(victims)
             Elements.RemoveAll(Function(e) gone.Contains(e))
@@ -229,7 +244,7 @@ Namespace CAMHost
                 w.WriteLine("CAMHOST" & vbTab & type)
                 For i = 0 To layerNumbers.Count - 1
                     Dim n = layerNumbers(i)
-                    Dim l = If(Find(n), New HostLayer With {.Color = ((n - 1) Mod 15) + 1})
+                    Dim l = If(Find(n), New HostLayer With {.Color = DefaultColor(n)})
                     w.WriteLine(String.Join(vbTab, "L", i + 1, Esc(l.Name), Esc(l.Type), Esc(l.Extension), l.Color, If(l.Visible, 1, 0), l.Negative))
                     For Each e In OnLayer(n)
                         w.WriteLine(String.Join(vbTab, "E", i + 1, e.Kind, e.DCode, Num(e.X1), Num(e.Y1), Num(e.X2), Num(e.Y2), Esc(e.RefDes), Esc(e.Text)))

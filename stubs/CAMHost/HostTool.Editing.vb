@@ -149,12 +149,7 @@ Namespace CAMHost
 
         ''' <summary>Copies the selected data onto the destination layer; they stay selected.</summary>
         Public Sub ReplicateSelected(destinationLayer As Integer)
-            HostModel.GetLayer(destinationLayer)
-            For Each e In HostModel.SelectedInOrder()
-                Dim c = e.Clone()
-                c.Layer = destinationLayer
-                HostModel.Elements.Add(c)
-            Next
+            HostModel.CopyToLayer(HostModel.SelectedInOrder(), destinationLayer)
         End Sub
 
         ''' <summary>Moves the selected data onto the destination layer and deselects it.</summary>

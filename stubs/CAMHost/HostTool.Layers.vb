@@ -44,7 +44,7 @@ Namespace CAMHost
         Public Property LayerColor(layerNumber As Integer) As Integer
             Get
                 Dim l = HostModel.Find(layerNumber)
-                Return If(l Is Nothing, ((layerNumber - 1) Mod 15) + 1, l.Color)
+                Return If(l Is Nothing, HostModel.DefaultColor(layerNumber), l.Color)
             End Get
             Set(value As Integer)
                 If value < 1 OrElse value >= HostModel.Palette.Length Then Throw New ArgumentOutOfRangeException("value", value, "No such colour")
@@ -88,12 +88,7 @@ Namespace CAMHost
 
         ''' <summary>Copies the source layer's data onto the destination layer.</summary>
         Public Sub LayerCopy(sourceLayer As Integer, destinationLayer As Integer)
-            HostModel.GetLayer(destinationLayer)
-            For Each e In HostModel.OnLayer(sourceLayer)
-                Dim c = e.Clone()
-                c.Layer = destinationLayer
-                HostModel.Elements.Add(c)
-            Next
+            HostModel.CopyToLayer(HostModel.OnLayer(sourceLayer), destinationLayer)
         End Sub
 
         ''' <summary>Deletes the layer's data; unless keepName, its name, type and settings too.</summary>
@@ -171,7 +166,7 @@ Namespace CAMHost
 
         ''' <summary>Moves the loaded layers down onto 1, 2, 3... keeping their order.</summary>
         Public Sub CompactLayers()
-            Dim used = Enumerable.Range(1, HostModel.HighestLoadedLayer()).Where(AddressOf HostModel.IsLoaded).ToList()
+            Dim used = LoadedLayers()
             Dim renumber = used.Select(Function(n, i) New KeyValuePair(Of Integer, Integer)(n, i + 1)).ToDictionary(Function(kv) kv.Key, Function(kv) kv.Value)
             Dim layers As New Dictionary(Of Integer, HostLayer)
             For Each n In used
