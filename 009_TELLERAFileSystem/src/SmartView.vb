@@ -322,6 +322,7 @@ Public Class SmartView
                         ' comma-separated list of accepted values.
                         Dim filterSubset As Dictionary(Of String, String) = smartFilters.Where(Function(s) Not {"searchText", "side", "dnp", "identified", "op_partno", "soldering"}.Contains(s.Key)).ToList().ToDictionary(Function(par) par.Key, Function(par) par.Value)
 
+                        Dim specMissing As Boolean = False
                         For Each specsFilter In filterSubset.Keys()
 
                             If Not filterSubset(specsFilter) = "" Then
@@ -331,12 +332,14 @@ Public Class SmartView
                                 ' The accepted values are lower-cased and trimmed, but the spec
                                 ' value is compared as stored.
                                 If partsSpecs.Where(Function(s) requiredvalueCleaned.Contains(s.value)).Count() = 0 Then
-                                    'No specs found with that value for the current filter specification, stop checking the other specifications
+                                    'No specs found with that value for the current filter specification, stop checking the other specifications and exclude the component
+                                    specMissing = True
                                     Exit For
                                 End If
 
                             End If
                         Next
+                        If specMissing Then Continue For
 
                     End If     'End checking SmartFilters
 

@@ -154,6 +154,11 @@ Public Class FileSystemTests
         Assert.Equal({"C1"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
         SmartView.ApplySmartViewFilters(New Dictionary(Of String, String) From {{"side", "-1"}}, area, parts)
         Assert.Equal({"R2"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
+        r1.BomElement.Specs = {New BOMPartSpecs With {.name = "Package", .value = "0603"}}
+        r2.BomElement.Specs = {New BOMPartSpecs With {.name = "Package", .value = "0805"}}
+        c1.BomElement.Specs = {}
+        SmartView.ApplySmartViewFilters(New Dictionary(Of String, String) From {{"package", " 0603"}}, area, parts)
+        Assert.Equal({"R1"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
 
         Dim rows = {"R10", "R2", "C1"}.Select(Function(s) New PCBDataItem With {.ReferenceDesignator = s}).OrderBy(Function(i) i.ReferenceDesignatorSortKey)
         Assert.Equal({"C1", "R2", "R10"}, rows.Select(Function(i) i.ReferenceDesignator))
