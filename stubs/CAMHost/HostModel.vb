@@ -237,17 +237,18 @@ Namespace CAMHost
         End Function
 
         ' ---- Files: "CAMHOST<TAB>type", then "L" lines (a layer) and "E" lines (an element), tab
-        ' separated, texts escaped, coordinates in inches.
+        ' separated, texts escaped, coordinates in inches; layers numbered 1, 2... unless keepNumbers.
 
-        Public Shared Sub WriteFile(fileName As String, type As String, layerNumbers As IList(Of Integer))
+        Public Shared Sub WriteFile(fileName As String, type As String, layerNumbers As IList(Of Integer), Optional keepNumbers As Boolean = False)
             Using w As New StreamWriter(fileName)
                 w.WriteLine("CAMHOST" & vbTab & type)
                 For i = 0 To layerNumbers.Count - 1
                     Dim n = layerNumbers(i)
                     Dim l = If(Find(n), New HostLayer With {.Color = DefaultColor(n)})
-                    w.WriteLine(String.Join(vbTab, "L", i + 1, Esc(l.Name), Esc(l.Type), Esc(l.Extension), l.Color, If(l.Visible, 1, 0), l.Negative))
+                    Dim number = If(keepNumbers, n, i + 1)
+                    w.WriteLine(String.Join(vbTab, "L", number, Esc(l.Name), Esc(l.Type), Esc(l.Extension), l.Color, If(l.Visible, 1, 0), l.Negative))
                     For Each e In OnLayer(n)
-                        w.WriteLine(String.Join(vbTab, "E", i + 1, e.Kind, e.DCode, Num(e.X1), Num(e.Y1), Num(e.X2), Num(e.Y2), Esc(e.RefDes), Esc(e.Text)))
+                        w.WriteLine(String.Join(vbTab, "E", number, e.Kind, e.DCode, Num(e.X1), Num(e.Y1), Num(e.X2), Num(e.Y2), Esc(e.RefDes), Esc(e.Text)))
                     Next
                 Next
             End Using

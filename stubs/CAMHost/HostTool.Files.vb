@@ -28,7 +28,7 @@ Namespace CAMHost
         End Sub
 
         Public Sub SaveJobData(fileName As String)
-            HostModel.WriteFile(fileName, "Job", LoadedLayers())
+            HostModel.WriteFile(fileName, "Job", LoadedLayers(), True)
         End Sub
 
         Private Shared Sub SetJob(fileName As String)

@@ -41,8 +41,8 @@ Public Class HostJobsTests
         Layer.SetTypeName(o, 1, "CPU")
         Layer.SetColor(o, 1, 12)
         Pad(1, 1, 2)
-        Layer.SetName(o, 2, "Outline")
-        Layer.SetVisibility(o, 2, False)
+        Layer.SetName(o, 3, "Outline")
+        Layer.SetVisibility(o, 3, False)
         Dim job = Temp("board.job")
         CAMFile.SaveJob(o, job, True)
         Dim saved = Describe(Layer.GetLayerList(o))
@@ -50,7 +50,7 @@ Public Class HostJobsTests
         Assert.Equal(Path.GetDirectoryName(job), CAMFile.GetCurrentDirectory(o))
 
         Layer.Delete(o, 1, True)
-        Layer.Delete(o, 2, True)
+        Layer.Delete(o, 3, True)
         Assert.Equal(0, Layer.GetHighestLoadedLayer(o))
 
         CAMFile.LoadJob(o, job)
