@@ -525,7 +525,7 @@ namespace TeldeVan.Comm.WebFile
         {
             get
             {
-                return (TransferSuccess);
+                return (!cancelTransfer);
             }
         }
 

@@ -50,6 +50,7 @@ namespace WebFile.Tests
 
             wft.DownloadFile(Win(Path.Combine(dir, "down")), name, Folder);
             Assert.Equal(bytes, File.ReadAllBytes(Path.Combine(dir, "down", name)));
+            Assert.True(wft.TransferSuccess);
 
             Assert.True(wft.DeleteFile(name, Folder));
             Assert.Empty(wft.ListFiles(Folder, false));
@@ -94,6 +95,7 @@ namespace WebFile.Tests
                 Assert.True(File.Exists(down));
                 form.CancelButton.PerformClick();
                 Pump(() => !wft.IsBusy());
+                Assert.False(wft.TransferSuccess);
                 wft.DeleteFile(name, Folder);
             });
             Assert.False(File.Exists(down));
