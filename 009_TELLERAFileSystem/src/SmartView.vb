@@ -162,8 +162,7 @@ Public Class SmartView
         'Prepare the final collection to save memory allocation operations
         '*************************************************'
         Dim visibleCollection As ObservableCollection(Of PCBDataItem) = New ObservableCollection(Of PCBDataItem)
-        ' Becomes True at the first entry that splits into more than one RefDes, and is not reset
-        ' for later entries.
+        ' True while the current entry splits into more than one RefDes.
         Dim is3DCollapsed As Boolean = False
 
         '*************************************************'
@@ -176,9 +175,7 @@ Public Class SmartView
             Dim smartListElement As PCBDataItem = New PCBDataItem
             Dim compRefDesArr() As String = Utility.GetIndividualRefDes(workingArea.ListComponents(indexListComponents).ReferenceDesignator)
 
-            If compRefDesArr.Count > 1 Then
-                is3DCollapsed = True
-            End If
+            is3DCollapsed = compRefDesArr.Count > 1
 
             '*************************************************'
             'For each single component of the 3D block try to compare with the filter. 
@@ -300,7 +297,7 @@ Public Class SmartView
                                 ' Filter "SMD, Unknown" gives {"smd", "unknown"}. An empty
                                 ' SolderingTech then passes, while "THT" is excluded.
                                 Dim solderFilterArrCleaned = (From x As String In solderFilterArr Select x.Replace(",", "").Trim().ToLower()).ToList()
-                                Dim currentSolder As String = componentFound.BomElement.SolderingTech.Trim().ToLower()
+                                Dim currentSolder As String = If(componentFound.BomElement?.SolderingTech, "").Trim().ToLower()
 
                                 If currentSolder = "" AndAlso Not (solderFilterArrCleaned.Contains("unknown")) OrElse
                                     (Not currentSolder = "" AndAlso Not solderFilterArrCleaned.Contains(currentSolder)) Then
@@ -326,12 +323,11 @@ Public Class SmartView
                         For Each specsFilter In filterSubset.Keys()
 
                             If Not filterSubset(specsFilter) = "" Then
-                                Dim partsSpecs = From s In componentFound.BomElement.Specs Where s.name.ToLower() = specsFilter.ToLower()
+                                Dim partsSpecs = From s In If(componentFound.BomElement?.Specs, {}) Where s.name.ToLower() = specsFilter.ToLower()
                                 Dim requiredValue() As String = filterSubset(specsFilter).Split(",")
                                 Dim requiredvalueCleaned = (From x As String In requiredValue Select x.Replace(",", "").Trim().ToLower()).ToList()
-                                ' The accepted values are lower-cased and trimmed, but the spec
-                                ' value is compared as stored.
-                                If partsSpecs.Where(Function(s) requiredvalueCleaned.Contains(s.value)).Count() = 0 Then
+                                ' The accepted values and the spec value are compared lower-cased and trimmed.
+                                If partsSpecs.Where(Function(s) requiredvalueCleaned.Contains(s.value?.Trim().ToLower())).Count() = 0 Then
                                     'No specs found with that value for the current filter specification, stop checking the other specifications and exclude the component
                                     specMissing = True
                                     Exit For

@@ -159,6 +159,17 @@ Public Class FileSystemTests
         c1.BomElement.Specs = {}
         SmartView.ApplySmartViewFilters(New Dictionary(Of String, String) From {{"package", " 0603"}}, area, parts)
         Assert.Equal({"R1"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
+        ' A part with no BOM data is left out by a spec filter and counts as unknown soldering.
+        c1.BomElement = Nothing
+        SmartView.ApplySmartViewFilters(New Dictionary(Of String, String) From {{"package", "0603"}}, area, parts)
+        Assert.Equal({"R1"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
+        SmartView.ApplySmartViewFilters(New Dictionary(Of String, String) From {{"soldering", "SMD, Unknown"}}, area, parts)
+        Assert.Equal({"R1, R2", "C1"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
+        ' A single part after a 3D block keeps its own side rules.
+        parts.Add("D1", Part("D1", "3", "0", "Both"))
+        area.ListComponents.Add(New PCBDataItem With {.ReferenceDesignator = "D1"})
+        SmartView.ApplySmartViewFilters(New Dictionary(Of String, String) From {{"side", "3"}}, area, parts)
+        Assert.Equal({"C1", "D1"}, area.VisibleComponents.Select(Function(i) i.ReferenceDesignator))
 
         Dim rows = {"R10", "R2", "C1"}.Select(Function(s) New PCBDataItem With {.ReferenceDesignator = s}).OrderBy(Function(i) i.ReferenceDesignatorSortKey)
         Assert.Equal({"C1", "R2", "R10"}, rows.Select(Function(i) i.ReferenceDesignator))
