@@ -92,8 +92,8 @@ Public Class SmartViewFormModel
 
     Private Sub TakeScreenshot(obj As Object)
         Try
-            ' Captures the primary screen only, from its top-left corner.
-            Using bitmap As New Bitmap(CInt(SystemParameters.PrimaryScreenWidth), CInt(SystemParameters.PrimaryScreenHeight))
+            ' Captures the primary screen only, from its top-left corner, at its size in pixels.
+            Using bitmap As New Bitmap(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width, System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height)
                 Using g As Graphics = Graphics.FromImage(bitmap)
                     g.CopyFromScreen(0, 0, 0, 0, bitmap.Size)
                 End Using

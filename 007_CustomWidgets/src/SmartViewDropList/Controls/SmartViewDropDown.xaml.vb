@@ -149,10 +149,10 @@ Partial Public Class SmartViewDropDown
 
     ''' <summary>
     ''' OriginalSource is the innermost element hit, and it inherits the row's item as DataContext.
-    ''' Clicks outside an item raise nothing. Handled stops the event from bubbling past this list.
+    ''' Clicks outside an item or on a header row raise nothing. Handled stops the event from bubbling past this list.
     ''' </summary>
     Private Sub ContentList_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
-        If TypeOf e.OriginalSource.DataContext Is IDropDownItem Then
+        If TypeOf e.OriginalSource.DataContext Is IDropDownItem AndAlso Not DirectCast(e.OriginalSource.DataContext, IDropDownItem).IsHeader Then
             RaiseSelectedItem(e.OriginalSource.DataContext)
             e.Handled = True
         End If
