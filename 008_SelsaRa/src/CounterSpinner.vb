@@ -65,13 +65,11 @@ Public Class CounterSpinner
     Private Shared Sub OnCounterChangce(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim spinner As CounterSpinner = CType(d, CounterSpinner)
         ' Invalid values are reverted to the old value, which calls back here again. Example:
-        ' Accumulate 5, range 0..20. Then 12 and 25 revert, and 15 stays. Accumulate must not be
-        ' zero, or Mod divides by zero.
-        If Not (e.NewValue Mod spinner.Accumulate = 0) Then
-            spinner.Counter = CInt(e.OldValue)
-        ElseIf e.NewValue < spinner.MinCounter Then
-            spinner.Counter = CInt(e.OldValue)
-        ElseIf e.NewValue > spinner.MaxCounter Then
+        ' Accumulate 5, range 0..20. Then 12 and 25 revert, and 15 stays. An old value that is
+        ' itself invalid (such as the default Integer.MaxValue) is not restored, or the two would
+        ' revert to each other without end. Accumulate must not be zero, or Mod divides by zero.
+        Dim isValid = Function(v As Integer) v Mod spinner.Accumulate = 0 AndAlso v >= spinner.MinCounter AndAlso v <= spinner.MaxCounter
+        If Not isValid(e.NewValue) AndAlso isValid(e.OldValue) Then
             spinner.Counter = CInt(e.OldValue)
         End If
     End Sub
@@ -81,6 +79,9 @@ Public Class CounterSpinner
     End Sub
 
     Private Sub OnLoadedControl(sender As Object, e As RoutedEventArgs)
+        ' Runs once per template: the parts keep their handlers when the control is unloaded and
+        ' loaded again, so a second Loaded would attach them twice.
+        RemoveHandler Me.Loaded, AddressOf OnLoadedControl
         ' The template must supply all three parts with these types. A missing one is Nothing and
         ' AddHandler throws.
         Dim partIncrease As Border = CType(Me.GetTemplateChild("PART_Increase"), Border)
@@ -131,9 +132,9 @@ Public Class CounterSpinner
     End Sub
 
     Private Sub TextBox_Pasting(sender As Object, e As DataObjectPastingEventArgs)
-        ' Reads the clipboard, not e.DataObject. Signed integers such as "-5" are accepted here,
-        ' unlike typing.
-        Dim pastedText As String = Clipboard.GetText()
+        ' Reads the inserted data, which is the dragged text on a drop. Signed integers such as
+        ' "-5" are accepted here, unlike typing.
+        Dim pastedText As String = TryCast(e.DataObject.GetData(DataFormats.Text), String)
 
         Dim number As Integer
         If String.IsNullOrEmpty(pastedText) OrElse Not Integer.TryParse(pastedText.Trim(), number) Then
