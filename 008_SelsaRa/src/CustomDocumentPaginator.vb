@@ -18,10 +18,10 @@ Public Class CustomDocumentPaginator
     Public Sub New(inner As DocumentPaginator)
         _inner = inner
 
-        ' Adjust the page size to leave space for the footer.
-        Dim adjustedHeight As Double = _inner.PageSize.Height - _footerHeight
-        ' This changes the inner paginator itself, and only the footer height is reserved. For
-        ' example, a 1056-high page leaves 976 for content. The reservation happens only here.
+        ' Adjust the page size to leave space for the header and the footer.
+        Dim adjustedHeight As Double = _inner.PageSize.Height - _headerHeight - _footerHeight
+        ' This changes the inner paginator itself. For example, a 1056-high page leaves 916 for
+        ' content. The reservation happens only here.
         _inner.PageSize = New Size(inner.PageSize.Width, adjustedHeight)
     End Sub
 
@@ -34,22 +34,26 @@ Public Class CustomDocumentPaginator
 
         ' Create a container visual to hold header, original page visual, and footer.
         Dim container = New ContainerVisual()
+        Dim content = New ContainerVisual()
 
         ' Add header and footer to the container.
         If pageNumber > 0 Then ' Only add header to pages after the first page
             ' pageNumber is zero-based and labels add one, so index 0 would print "Page 1 of n".
             Dim header As Visual = CreateHeader(pageNumber + 1)
             container.Children.Add(header)
+            ' The page visual moves below the header band.
+            content.Transform = New TranslateTransform(0, _headerHeight)
         End If
         ' Children render in the order they are added, so where they overlap the footer draws on
         ' top of the page visual.
-        container.Children.Add(basePage.Visual)
+        content.Children.Add(basePage.Visual)
+        container.Children.Add(content)
         Dim footer As Visual = CreateFooter(pageNumber + 1)
         container.Children.Add(footer)
 
-        ' Create a new DocumentPage with the container as the visual
+        ' Create a new DocumentPage of the whole page with the container as the visual
         ' and the original page's BleedBox and ContentBox.
-        Return New DocumentPage(container, PageSize, basePage.BleedBox, basePage.ContentBox)
+        Return New DocumentPage(container, New Size(PageSize.Width, PageSize.Height + _headerHeight + _footerHeight), basePage.BleedBox, basePage.ContentBox)
     End Function
 
     Private Function CreateFooter(pageNumber As Integer) As Visual
@@ -97,9 +101,9 @@ Public Class CustomDocumentPaginator
 
         ' Measure and Arrange the footer
         footerBorder.Measure(New Size(PageSize.Width, _footerHeight))
-        ' PageSize here is the inner size already reduced in the constructor. With 976, the footer
-        ' band spans 896 to 976.
-        footerBorder.Arrange(New Rect(0, PageSize.Height - _footerHeight, PageSize.Width, _footerHeight))
+        ' PageSize here is the inner size already reduced in the constructor, so the footer takes the
+        ' band reserved below the header and the content. With 916, it spans 976 to 1056.
+        footerBorder.Arrange(New Rect(0, _headerHeight + PageSize.Height, PageSize.Width, _footerHeight))
 
         Return footerBorder
     End Function
@@ -148,7 +152,8 @@ Public Class CustomDocumentPaginator
             Return _inner.PageSize
         End Get
         Set(value As Size)
-            ' Values set here reach the inner paginator unchanged; no footer space is subtracted.
+            ' Values set here reach the inner paginator unchanged; no header or footer space is
+            ' subtracted.
             _inner.PageSize = value
         End Set
     End Property
