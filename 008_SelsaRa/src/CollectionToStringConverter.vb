@@ -11,16 +11,17 @@ Public Class CollectionToStringConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
         Dim returnVal As String = String.Empty
+        Dim itemSeparator As String = separator
 
         ' Check for differnt parameter
-        If TypeOf (parameter) Is String AndAlso Not String.IsNullOrEmpty(CStr(parameter)) Then separator = CStr(parameter)
+        If TypeOf (parameter) Is String AndAlso Not String.IsNullOrEmpty(CStr(parameter)) Then itemSeparator = CStr(parameter)
 
         ' Only collections typed as strings are joined. Other collections fall through to
         ' ToString.
         If TypeOf (value) Is IEnumerable(Of String) Then
             Dim stringItems As IEnumerable(Of String) = value
-            returnVal = String.Join(separator, stringItems)
-        Else
+            returnVal = String.Join(itemSeparator, stringItems)
+        ElseIf value IsNot Nothing Then
             returnVal = value.ToString
         End If
 

@@ -25,8 +25,8 @@ Public Class IntegerToBoolConverter
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-        ' Whatever the state, the parameter is handed back, so the source takes the parameter's
-        ' value.
-        Return parameter
+        ' Only the checked button hands its parameter back; an unchecked one leaves the source as
+        ' it is.
+        Return If(CBool(value), parameter, Binding.DoNothing)
     End Function
 End Class

@@ -15,7 +15,7 @@ Public Class IsSelectedInAnotherCollectionConverter
         ' With one bound value, First and Last are the same object, so no search is done.
         If itemToSearch Is Nothing OrElse values.Count <= 1 Then Return False
 
-        Dim itemsToSearchIn = CType(values.First, IEnumerable(Of Object))
+        Dim itemsToSearchIn = TryCast(values.First, IEnumerable(Of Object))
 
         If itemsToSearchIn Is Nothing OrElse Not itemsToSearchIn.Any Then Return False
 

@@ -25,7 +25,7 @@ Public Class RowIndexToBoolConverter
                 Return True
             End If
 
-        ElseIf True = (TypeOf (values.First) Is Integer And curindex = values.First) Then
+        ElseIf True = (TypeOf (values.First) Is Integer AndAlso curindex = values.First) Then
             Return True
         End If
 
