@@ -116,11 +116,11 @@ Public Class SvgControl
 
     ''' <summary>
     ''' Rebuilds from the untouched Source, so successive brush changes never compound. Nothing
-    ''' happens before the first image has been loaded.
+    ''' happens before the first image has been loaded, or once Source has been cleared.
     ''' </summary>
     Private Shared Sub OnStrokeBrushPropertyChanged(ByVal d As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
         Dim svgImageControl As SvgControl = d
-        If svgImageControl.DrawImage IsNot Nothing Then
+        If svgImageControl.DrawImage IsNot Nothing AndAlso svgImageControl.Source IsNot Nothing Then
             svgImageControl.LoadImage(svgImageControl.Source)
         End If
     End Sub
@@ -161,7 +161,7 @@ Public Class SvgControl
             resultDrawing = New GeometryDrawing(paintBrush, strokePen, sourceGeometry.Geometry)
         ElseIf originDrawing.GetType Is GetType(DrawingGroup) Then
             Dim sourceGroup As DrawingGroup = originDrawing
-            Dim forNewDrawingGroup = New DrawingGroup With {.Children = New DrawingCollection}
+            Dim forNewDrawingGroup = New DrawingGroup With {.Children = New DrawingCollection, .Transform = sourceGroup.Transform, .ClipGeometry = sourceGroup.ClipGeometry, .Opacity = sourceGroup.Opacity}
             For Each itemDrawing In sourceGroup.Children
                 forNewDrawingGroup.Children.Add(ProcessDrawing(itemDrawing))
             Next

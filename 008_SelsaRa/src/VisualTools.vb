@@ -17,11 +17,12 @@ Public Class VisualTools
 
         Dim parent As DependencyObject = visualChild
         ' A Run is not a Visual, so VisualTreeHelper.GetParent would throw on it; its logical
-        ' parent is used as the starting point instead.
+        ' parent is tested first and then used as the starting point instead.
         If TypeOf visualChild Is Documents.Run Then
             Dim textRun As Documents.Run = TryCast(visualChild, Documents.Run)
             If textRun.Parent Is Nothing Then Return Nothing
             parent = textRun.Parent
+            If TypeOf parent Is T Then Return TryCast(parent, T)
         End If
 
         ' Get the parent of the visual object
@@ -81,14 +82,16 @@ Public Class VisualTools
 
         If e.DataObject.GetDataPresent(DataFormats.Text) Then
             Dim text As String = CStr(e.DataObject.GetData(DataFormats.Text))
+            Dim parsed As Double
             If Not IsTextAllowed(DirectCast(sender, TextBox), text) Then
                 ' Paste operation is not allowed -> Cancel command.
                 e.CancelCommand()
                 Exit Sub
-            Else
+            ElseIf Double.TryParse(text, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture(), parsed) Then
 
-                ' The paste is replaced by the parsed number as text, so "1e3" arrives as "1000".
-                Dim ds As String = Double.Parse(text, System.Globalization.CultureInfo.InvariantCulture())
+                ' The paste is replaced by the parsed number as text, so "1e3" arrives as "1000". A
+                ' fragment that is no number alone, such as "-" or ".", is pasted as it is.
+                Dim ds As String = parsed
 
                 Dim newDataObj As New DataObject
                 newDataObj.SetData(DataFormats.Text, ds.ToString(System.Globalization.CultureInfo.InvariantCulture()))
