@@ -23,8 +23,7 @@ Public Class LinkToImageSourceConverter
                 'check if relative or absolute
                 If Uri.TryCreate(link, UriKind.RelativeOrAbsolute, imageUri) Then
                     Try
-                        ' The second argument is a timeout value. DownloadWebImage does not use
-                        ' it.
+                        ' The second argument is the download's timeout in milliseconds.
                         Dim newimage As BitmapImage = DownloadWebImage(imageUri, 700)
                         If newimage IsNot Nothing Then Return newimage Else Return Nothing
                     Catch ex As Exception
@@ -53,21 +52,22 @@ Public Class LinkToImageSourceConverter
     Public Function DownloadWebImage(uri As Uri, timeout As Integer) As BitmapImage
         Dim imageData As Byte() = Nothing
         Dim newImage As Object = Nothing
-        Dim wc As New WebClient
+        Using wc As New ImageWebClient With {.Timeout = timeout}
 
-        ' These settings apply to the whole process. Every later request in the application is
-        ' limited to TLS 1.2.
-        ServicePointManager.Expect100Continue = True
-        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
+            ' These settings apply to the whole process. Every later request in the application is
+            ' limited to TLS 1.2.
+            ServicePointManager.Expect100Continue = True
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12
 
-        'add heranders
-        wc.Headers(HttpRequestHeader.UserAgent) = "Mozilla/5.0 (Windows NT 10.0; Win64; x64)"
-        wc.Headers.Add(HttpRequestHeader.Accept, "*/*")
-        wc.Headers.Add(HttpRequestHeader.Referer, "https://www.portal.example/")
-        wc.Headers.Add(HttpRequestHeader.AcceptEncoding, "gzip, deflate, br")
+            'add heranders; only the encodings that the request decompresses are offered
+            wc.Headers(HttpRequestHeader.UserAgent) = "Mozilla/5.0 (Windows NT 10.0; Win64; x64)"
+            wc.Headers.Add(HttpRequestHeader.Accept, "*/*")
+            wc.Headers.Add(HttpRequestHeader.Referer, "https://www.portal.example/")
+            wc.Headers.Add(HttpRequestHeader.AcceptEncoding, "gzip, deflate")
 
-        'download image
-        imageData = wc.DownloadData(uri)
+            'download image
+            imageData = wc.DownloadData(uri)
+        End Using
 
         'convert image to bitmapimage
         If imageData IsNot Nothing And imageData.Length > 0 Then
@@ -88,4 +88,25 @@ Public Class LinkToImageSourceConverter
         image.EndInit()
         Return image
     End Function
+
+    ''' <summary>
+    ''' A WebClient whose requests time out after Timeout milliseconds and decompress a gzip or
+    ''' deflate body.
+    ''' </summary>
+    Private Class ImageWebClient
+        Inherits WebClient
+
+        Public Property Timeout As Integer
+
+        Protected Overrides Function GetWebRequest(address As Uri) As WebRequest
+            Dim request As WebRequest = MyBase.GetWebRequest(address)
+            request.Timeout = Timeout
+            Dim httpRequest As HttpWebRequest = TryCast(request, HttpWebRequest)
+            If httpRequest IsNot Nothing Then
+                httpRequest.ReadWriteTimeout = Timeout
+                httpRequest.AutomaticDecompression = DecompressionMethods.GZip Or DecompressionMethods.Deflate
+            End If
+            Return request
+        End Function
+    End Class
 End Class
