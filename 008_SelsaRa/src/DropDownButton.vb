@@ -157,7 +157,7 @@ Public Class DropDownButton
             ' IsBusy ends up True only when this control acted on the click.
             IsBusy = True
         End If
-        MyBase.OnMouseRightButtonUp(e)
+        MyBase.OnMouseLeftButtonUp(e)
     End Sub
 
     Protected Overrides Sub OnPreviewGotKeyboardFocus(e As KeyboardFocusChangedEventArgs)

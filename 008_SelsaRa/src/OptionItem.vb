@@ -249,7 +249,7 @@ Public Class OptionItem
             RaiseEvent Click(Me, e)
             e.Handled = True
         End If
-        MyBase.OnMouseRightButtonUp(e)
+        MyBase.OnMouseLeftButtonUp(e)
     End Sub
 
     Private Sub HandleMouseUp(e As MouseButtonEventArgs)
