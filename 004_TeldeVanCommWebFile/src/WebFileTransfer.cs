@@ -1944,6 +1944,7 @@ namespace TeldeVan.Comm.WebFile
                 {
                     fls.RequestHeaderValue = header;
                     fstatus = fls.DeleteFile(filename);
+                    break;
                 }
                 catch (WebException wex)
                 {

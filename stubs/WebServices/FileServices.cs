@@ -110,7 +110,7 @@ namespace WebServicesHost
             Check("DeleteServerFile", Hash(fileName));
             string path = Local(fileName);
             if (!File.Exists(path))
-                throw new FileNotFoundException("No such file: " + fileName);
+                return false;
             File.Delete(path);
             return true;
         }

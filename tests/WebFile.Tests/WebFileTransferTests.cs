@@ -7,6 +7,7 @@ using System.IO;
 using System.Linq;
 using System.Runtime.ExceptionServices;
 using System.Threading;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using TeldeVan.Comm.WebFile;
 using Xunit;
@@ -113,8 +114,10 @@ namespace WebFile.Tests
             Assert.Equal(full, Assert.Throws<Exception>(() => wft.DownloadFile(Win(dir), name, "C:\\up")).Message);
             Assert.Equal(full, Assert.Throws<Exception>(() => wft.ListFiles("C:\\up", false)).Message);
             Assert.Equal(full, Assert.Throws<Exception>(() => wft.DeleteFile(name, "C:\\up")).Message);
-            // A file the server lacks: the delete is retried, then refused.
-            Assert.StartsWith("File deletion failed.", Assert.Throws<Exception>(() => wft.DeleteFile(name, "")).Message);
+            // A file the server lacks: the server answers that the delete failed, and so does DeleteFile.
+            var delete = Task.Run(() => wft.DeleteFile(name, ""));
+            Assert.True(delete.Wait(10000), "DeleteFile still calls the server");
+            Assert.False(delete.Result);
         }
 
         /// <summary>Starts an asynchronous download in 16 KB chunks, presses Pause on its form at
