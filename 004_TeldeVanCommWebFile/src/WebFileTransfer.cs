@@ -158,7 +158,7 @@ namespace TeldeVan.Comm.WebFile
         public WebFileTransfer(Form owner, bool showMessages)
         {
             parent = owner;					//Pointer to the parent form
-            showDialogs = true;
+            showDialogs = showMessages;
             SetDefaults();
         }
 
@@ -1082,6 +1082,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1107,6 +1109,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1202,6 +1206,8 @@ namespace TeldeVan.Comm.WebFile
                                         {
                                         }
                                         transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                        progressThread.Abort();
+                                        transferForm = null;
                                         cancelTransfer = true;
                                         return false;
                                     }
@@ -1236,6 +1242,8 @@ namespace TeldeVan.Comm.WebFile
                                         {
                                         }
                                         transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                        progressThread.Abort();
+                                        transferForm = null;
                                         cancelTransfer = true;
                                         return false;
                                     }
@@ -1282,6 +1290,11 @@ namespace TeldeVan.Comm.WebFile
                 }
                 catch
                 {
+                }
+                if (showDialogs)
+                {
+                    progressThread.Abort();
+                    transferForm = null;
                 }
                 return (false);
             }
@@ -1610,6 +1623,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1634,6 +1649,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1730,6 +1747,8 @@ namespace TeldeVan.Comm.WebFile
                                 else
                                 {
                                     transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                    progressThread.Abort();
+                                    transferForm = null;
                                     cancelTransfer = true;
                                     return (false);
                                 }
@@ -1755,6 +1774,8 @@ namespace TeldeVan.Comm.WebFile
                                 else
                                 {
                                     transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                    progressThread.Abort();
+                                    transferForm = null;
                                     cancelTransfer = true;
                                     return (false);
                                 }
@@ -1788,6 +1809,11 @@ namespace TeldeVan.Comm.WebFile
                 }
                 catch
                 {
+                }
+                if (showDialogs)
+                {
+                    progressThread.Abort();
+                    transferForm = null;
                 }
                 return (false);
             }
