@@ -120,11 +120,12 @@ namespace TeldeVan.Comm.WebFile
 
         /// <summary>
         /// Every close, including CloseWithDelay and the title bar button, reports Cancel to
-        /// subscribers.
+        /// subscribers, if any are left.
         /// </summary>
         private void TransferForm_FormClosing(object sender, FormClosingEventArgs e)
         {
-            formEvent( FormButton.Cancel );
+            if (formEvent != null)
+                formEvent( FormButton.Cancel );
         }
 
         protected override void Dispose( bool disposing )

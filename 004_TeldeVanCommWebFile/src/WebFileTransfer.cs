@@ -652,6 +652,7 @@ namespace TeldeVan.Comm.WebFile
             {
                 if (!cancelTransfer)
                     transferForm.UpdateStatus("Transfer complete", 100);
+                transferForm.formEvent -= new TransferFormEvent(TransferForm_formEvent);
                 transferForm.CloseWithDelay(500);
                 transferForm.Dispose();
             }
@@ -1304,6 +1305,7 @@ namespace TeldeVan.Comm.WebFile
                 {
                     if (!cancelTransfer)
                         transferForm.UpdateStatus("Transfer complete", 100);
+                    transferForm.formEvent -= new TransferFormEvent(TransferForm_formEvent);
                     progressThread.Abort();
                     transferForm = null;
                 }
@@ -1823,6 +1825,7 @@ namespace TeldeVan.Comm.WebFile
                 {
                     if (!cancelTransfer)
                         transferForm.UpdateStatus("Transfer complete", 100);
+                    transferForm.formEvent -= new TransferFormEvent(TransferForm_formEvent);
                     progressThread.Abort();
                     transferForm = null;
                 }

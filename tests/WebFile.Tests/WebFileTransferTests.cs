@@ -77,7 +77,8 @@ namespace WebFile.Tests
                 var pause = (Button)form.Controls.Find("btnStop_Resume", true)[0];
                 Assert.Equal("&Resume", pause.Text);
                 pause.PerformClick();
-                Pump(() => !wft.IsBusy());
+                Pump(() => form.IsDisposed); // the form closes once the download is done
+                Assert.True(wft.TransferSuccess);
                 wft.DeleteFile(name, Folder);
             });
             Assert.Equal(bytes, File.ReadAllBytes(down));
