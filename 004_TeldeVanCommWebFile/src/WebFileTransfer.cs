@@ -158,7 +158,7 @@ namespace TeldeVan.Comm.WebFile
         public WebFileTransfer(Form owner, bool showMessages)
         {
             parent = owner;					//Pointer to the parent form
-            showDialogs = true;
+            showDialogs = showMessages;
             SetDefaults();
         }
 
@@ -652,6 +652,7 @@ namespace TeldeVan.Comm.WebFile
             {
                 if (!cancelTransfer)
                     transferForm.UpdateStatus("Transfer complete", 100);
+                transferForm.formEvent -= new TransferFormEvent(TransferForm_formEvent);
                 transferForm.CloseWithDelay(500);
                 transferForm.Dispose();
             }
@@ -1082,6 +1083,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1107,6 +1110,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1202,6 +1207,8 @@ namespace TeldeVan.Comm.WebFile
                                         {
                                         }
                                         transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                        progressThread.Abort();
+                                        transferForm = null;
                                         cancelTransfer = true;
                                         return false;
                                     }
@@ -1236,6 +1243,8 @@ namespace TeldeVan.Comm.WebFile
                                         {
                                         }
                                         transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                        progressThread.Abort();
+                                        transferForm = null;
                                         cancelTransfer = true;
                                         return false;
                                     }
@@ -1283,6 +1292,11 @@ namespace TeldeVan.Comm.WebFile
                 catch
                 {
                 }
+                if (showDialogs)
+                {
+                    progressThread.Abort();
+                    transferForm = null;
+                }
                 return (false);
             }
             else
@@ -1291,6 +1305,7 @@ namespace TeldeVan.Comm.WebFile
                 {
                     if (!cancelTransfer)
                         transferForm.UpdateStatus("Transfer complete", 100);
+                    transferForm.formEvent -= new TransferFormEvent(TransferForm_formEvent);
                     progressThread.Abort();
                     transferForm = null;
                 }
@@ -1610,6 +1625,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1634,6 +1651,8 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                progressThread.Abort();
+                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1730,6 +1749,8 @@ namespace TeldeVan.Comm.WebFile
                                 else
                                 {
                                     transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                    progressThread.Abort();
+                                    transferForm = null;
                                     cancelTransfer = true;
                                     return (false);
                                 }
@@ -1755,6 +1776,8 @@ namespace TeldeVan.Comm.WebFile
                                 else
                                 {
                                     transferForm.UpdateStatus("Transfer failed", progressPercent);
+                                    progressThread.Abort();
+                                    transferForm = null;
                                     cancelTransfer = true;
                                     return (false);
                                 }
@@ -1789,6 +1812,11 @@ namespace TeldeVan.Comm.WebFile
                 catch
                 {
                 }
+                if (showDialogs)
+                {
+                    progressThread.Abort();
+                    transferForm = null;
+                }
                 return (false);
             }
             else
@@ -1797,6 +1825,7 @@ namespace TeldeVan.Comm.WebFile
                 {
                     if (!cancelTransfer)
                         transferForm.UpdateStatus("Transfer complete", 100);
+                    transferForm.formEvent -= new TransferFormEvent(TransferForm_formEvent);
                     progressThread.Abort();
                     transferForm = null;
                 }
@@ -1944,6 +1973,7 @@ namespace TeldeVan.Comm.WebFile
                 {
                     fls.RequestHeaderValue = header;
                     fstatus = fls.DeleteFile(filename);
+                    break;
                 }
                 catch (WebException wex)
                 {
