@@ -31,7 +31,7 @@ Public Class Layer
         ''' Used by CoreCam Rotation Polarity, Panel and Labeling functions
         ''' </summary>
         ''' <remarks></remarks>
-        Public Const BottomSolderPaste = "BottomSolderMask"
+        Public Const BottomSolderPaste = "BottomSolderPaste"
         ''' <summary>
         ''' Used by CoreCam Rotation Polarity, Panel and Labeling functions
         ''' </summary>
@@ -56,7 +56,7 @@ Public Class Layer
         ''' Used by CoreCam Rotation Polarity, Panel and Labeling functions
         ''' </summary>
         ''' <remarks></remarks>
-        Public Const TopSolderPaste = "TopSolderMask"
+        Public Const TopSolderPaste = "TopSolderPaste"
         ''' <summary>
         ''' Used by CoreCam Rotation Polarity, Panel and Labeling functions
         ''' </summary>

@@ -81,9 +81,9 @@ Public Class Selection
         Try
             ' If the units overload throws, the call is retried without a units argument and with
             ' unconverted X and Y.
-            o.CAM.SelectClosestExWithUnits(Mode, X, Y, False, Units)
+            o.CAM.SelectClosestExWithUnits(Mode, X, Y, AtEndpointOnly, Units)
         Catch ex As Exception
-            o.CAM.SelectClosestEx(Mode, X, Y, False)
+            o.CAM.SelectClosestEx(Mode, X, Y, AtEndpointOnly)
         End Try
     End Sub
 
@@ -96,9 +96,9 @@ Public Class Selection
                 Selection.SelectClosest(o, Mode, X, Y, AtEndpointOnly, Units)
             Else
                 Try
-                    o.CAM.SelectClosestExPreserveCursor(Mode, X, Y, False, Units)
+                    o.CAM.SelectClosestExPreserveCursor(Mode, X, Y, AtEndpointOnly, Units)
                 Catch ex As Exception
-                    o.CAM.SelectClosestExPreserveCursor(Mode, X, Y, False)
+                    o.CAM.SelectClosestExPreserveCursor(Mode, X, Y, AtEndpointOnly)
                 End Try
             End If
         Catch ex As Exception
@@ -108,9 +108,9 @@ Public Class Selection
 
     Public Shared Sub SelectClosestFromMultiplePoints(o As CAMObject, Mode As String, Points As String, AtEndpointOnly As Boolean, Units As String)
         Try
-            o.CAM.SelectClosestExFromMultiplePointsAndPreserveCursor(Mode, Points, False, Units)
+            o.CAM.SelectClosestExFromMultiplePointsAndPreserveCursor(Mode, Points, AtEndpointOnly, Units)
         Catch ex As Exception
-            o.CAM.SelectClosestExFromMultiplePointsAndPreserveCursor(Mode, Points, False)
+            o.CAM.SelectClosestExFromMultiplePointsAndPreserveCursor(Mode, Points, AtEndpointOnly)
         End Try
     End Sub
 

@@ -68,15 +68,21 @@ Namespace CAMHost
             HostModel.ApplySelection("New", HostModel.Elements.Where(Function(e) wanted.Contains(e.Layer) AndAlso HostModel.IsSelectable(e)))
         End Sub
 
-        ''' <summary>Picks the candidate nearest to the point (distance to its limits).</summary>
-        Private Shared Function Closest(x As Double, y As Double) As List(Of HostElement)
-            Dim found = HostModel.Candidates().OrderBy(Function(e) Math.Pow(Math.Max(0, Math.Max(e.X1 - x, x - e.X2)), 2) + Math.Pow(Math.Max(0, Math.Max(e.Y1 - y, y - e.Y2)), 2)).
+        ''' <summary>Picks the candidate nearest to the point: distance to its limits, or at endpoints
+        ''' only to the nearest corner of its limits.</summary>
+        Private Shared Function Closest(x As Double, y As Double, atEndpointOnly As Boolean) As List(Of HostElement)
+            Dim found = HostModel.Candidates().OrderBy(Function(e) Math.Pow(Gap(e.X1, e.X2, x, atEndpointOnly), 2) + Math.Pow(Gap(e.Y1, e.Y2, y, atEndpointOnly), 2)).
                 ThenBy(Function(e) Math.Pow(e.X - x, 2) + Math.Pow(e.Y - y, 2)).Take(1).ToList()
             Return found
         End Function
 
+        Private Shared Function Gap(low As Double, high As Double, v As Double, atEndpointOnly As Boolean) As Double
+            If atEndpointOnly Then Return Math.Min(Math.Abs(low - v), Math.Abs(high - v))
+            Return Math.Max(0, Math.Max(low - v, v - high))
+        End Function
+
         Public Sub SelectClosestExWithUnits(mode As String, x As Double, y As Double, atEndpointOnly As Boolean, units As String)
-            HostModel.ApplySelection(mode, Closest(HostModel.ToInch(x, units), HostModel.ToInch(y, units)))
+            HostModel.ApplySelection(mode, Closest(HostModel.ToInch(x, units), HostModel.ToInch(y, units), atEndpointOnly))
         End Sub
 
         Public Sub SelectClosestEx(mode As String, x As Double, y As Double, atEndpointOnly As Boolean)
@@ -93,7 +99,7 @@ Namespace CAMHost
             Dim picked As New List(Of HostElement)
             For Each line In points.Split(New Char() {ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.RemoveEmptyEntries)
                 Dim p = HostModel.ParsePoint(line, units)
-                picked.AddRange(Closest(p(0), p(1)))
+                picked.AddRange(Closest(p(0), p(1), atEndpointOnly))
             Next
             HostModel.ApplySelection(mode, picked)
         End Sub
