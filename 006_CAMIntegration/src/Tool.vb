@@ -75,10 +75,9 @@ Public Class Tool
         ' This guys sends the data to CopySelectedWithUnits() in COMConnect.AccessCAM.vb
         Try
             ' The fallback passes the same deltas without Units, so they are read in the tool's
-            ' default units whatever Units held. Any exception triggers it, not only a missing
-            ' method.
+            ' default units. Only a missing method triggers it; any other error is raised.
             o.CAM.CopySelectedWithUnits(deltaX, deltaY, Units)
-        Catch ex As Exception
+        Catch ex As MissingMemberException
             'If o.CAM.CopySelected() pass with Default Units as Inch...
             o.CAM.CopySelected(deltaX, deltaY)
         End Try
@@ -90,10 +89,10 @@ Public Class Tool
     Public Shared Sub MoveSelected(ByVal o As CAMObject, ByVal deltaX As Double, ByVal deltaY As Double, ByVal Units As String)
         ' This guys sends the data to MoveSelectedWithUnits() in COMConnect.AccessCAM.vb
         Try
-            ' As in CopySelected, the fallback drops Units and applies the same numbers in the
-            ' tool's default units.
+            ' As in CopySelected, only a missing method falls back; it drops Units and applies the
+            ' same numbers in the tool's default units.
             o.CAM.MoveSelectedWithUnits(deltaX, deltaY, Units)
-        Catch ex As Exception
+        Catch ex As MissingMemberException
             'If o.CAM.MoveSelected() pass with Default Units as Inch...
             o.CAM.MoveSelected(deltaX, deltaY)
         End Try
@@ -257,9 +256,10 @@ Public Class Tool
     'ReplaceDCode is False. New custom pad will be inserted in the same polarity as the current dCode. 
 
     Public Shared Function BuildCustomPadFromFrame(ByVal o As CAMObject, ByVal dCode As Integer) As Boolean
-        ' dCode goes straight through to BuildCustomFromFrame. The long result becomes Boolean,
-        ' with nonzero meaning True.
-        Return o.CAM.BuildCustomFromFrame(dCode)
+        ' dCode becomes the current dCode and ReplaceDCode is False, so a new custom pad is made.
+        ' The long result becomes Boolean, with nonzero meaning True.
+        Tool.SetDCode(o, dCode)
+        Return o.CAM.BuildCustomFromFrame(False)
     End Function
 
     ' ************************************************************************************************************************************

@@ -145,6 +145,7 @@ Public Class HostJobsTests
         Assert.Equal("TopSilkScreen", LayerCatalog.FindBestMatch("top overlay").KeyName)
         Assert.Equal("BottomSolderMask", LayerCatalog.FindBestMatch("Botom Solder Msk").KeyName)
         Assert.Equal("TopSolderPaste", LayerCatalog.FindBestMatches("Top Paste", 2).First().KeyName)
+        Assert.Equal({"SPU", "SPL"}, {LayerCatalog.FindByKeyName(Layer.Names.TopSolderPaste).LayerType, LayerCatalog.FindByKeyName(Layer.Names.BottomSolderPaste).LayerType})
         Assert.Contains(LayerCatalog.FindBySide(Layer.Side.Top), Function(d) d.KeyName = "BoardOutline")
         Assert.DoesNotContain(LayerCatalog.FindBySide(Layer.Side.Top), Function(d) d.Side = Layer.Side.Bottom)
     End Sub
@@ -192,6 +193,39 @@ Public Class HostJobsTests
         p = Selection.ExtractPropertiesFromSelected(o, "inch")
         Assert.Equal(2, Selection.GetSelectedElementCounts(o))
         Assert.Equal({2.0, 2.5}, {Double.Parse(p.CenterX), Double.Parse(p.CenterY)})
+    End Sub
+
+    <Fact>
+    Public Sub J8_EndpointOnlySelectionPicksByTheEnds()
+        Pad(1, 1, 0.3)
+        Tool.InsertTrace(o, False, "0", "0", "2", "0")
+        Selection.SelectClosest(o, "New", 1, 0, True, "inch")
+        Assert.Equal("Pad", Selection.ExtractPropertiesFromSelected(o, "inch").Type)
+        Selection.SelectClosest(o, "New", 1, 0, False, True, "inch")
+        Assert.Equal("Pad", Selection.ExtractPropertiesFromSelected(o, "inch").Type)
+        Selection.SelectClosestFromMultiplePoints(o, "New", "1 0", True, "inch")
+        Assert.Equal("Pad", Selection.ExtractPropertiesFromSelected(o, "inch").Type)
+    End Sub
+
+    <Fact>
+    Public Sub J9_CustomPadFromFrameLeavesTheCurrentDCodeAsItWas()
+        Pad(1, 0, 0)
+        Display.DrawFrame(o, 0, 0, 0.5, 0.5, "inch")
+        Assert.True(Tool.BuildCustomPadFromFrame(o, 20))
+        Pad(1, 1, 1)
+        Selection.SelectClosest(o, "New", 1, 1, False, "inch")
+        Dim p = Selection.ExtractPropertiesFromSelected(o, "inch")
+        Assert.Equal({"1.00500000", "0.99500000"}, {p.X1, p.X2})
+    End Sub
+
+    <Fact>
+    Public Sub J9_MoveAndCopyInUnitsTheHostRefusesFailAndLeaveTheData()
+        Pad(1, 1, 1)
+        Selection.SelectLayer(o, 1, "New")
+        Assert.ThrowsAny(Of Exception)(Sub() Tool.MoveSelected(o, 0, 1, "parsec"))
+        Assert.ThrowsAny(Of Exception)(Sub() Tool.CopySelected(o, 1, 0, "parsec"))
+        Selection.SelectLayer(o, 1, "New")
+        Assert.Equal("1 1 1", Selection.GetElementSelectedCenter(o, "inch"))
     End Sub
 
     <Fact>
