@@ -58,8 +58,8 @@ Public Class LinkToViewMateDeluxe
     End Function
     Private Function KillViewMateDeluxeAndStartNew(intCAMID As Integer) As Integer
         Dim intProcessID As Integer = -1
-        Dim p As Process = Process.GetProcessById(intCAMID)
         Try
+            Dim p As Process = Process.GetProcessById(intCAMID)
             ' Read the path before Kill, while the module is still readable.
             Dim cp As String = p.MainModule.FileName
             p.Kill()

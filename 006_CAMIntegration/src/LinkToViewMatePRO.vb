@@ -58,8 +58,8 @@ Friend Class LinkToViewMatePRO
     End Function
     Private Function KillViewMatePROAndStartNew(intCAMID As Integer) As Integer
         Dim intProcessID As Integer = -1
-        Dim p As Process = Process.GetProcessById(intCAMID)
         Try
+            Dim p As Process = Process.GetProcessById(intCAMID)
             ' Read the path before Kill, while the module is still readable.
             Dim cp As String = p.MainModule.FileName
             p.Kill()

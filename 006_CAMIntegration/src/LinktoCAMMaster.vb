@@ -93,24 +93,26 @@ Public Class LinkToCAMMaster
 
         Dim intSaveCAMMasterProcessID As Integer = -1
 
-        ' Kill the instance of CAMMaster that was opened because it blew the darn doors off
-        Dim MyProcess As Process = Process.GetProcessById(intCAMID)
-
         Try
 
-            ' The path is read before Kill because MainModule cannot be read once the process has
-            ' exited.
-            Dim sPath As String = MyProcess.MainModule.FileName
-            MyProcess.Kill()
+            ' Kill the instance of CAMMaster that was opened because it blew the darn doors off
+            Using MyProcess As Process = Process.GetProcessById(intCAMID)
+                ' The path is read before Kill because MainModule cannot be read once the process has
+                ' exited.
+                Dim sPath As String = MyProcess.MainModule.FileName
+                MyProcess.Kill()
 
-            'Start a new process using the name we just killed...
-            intSaveCAMMasterProcessID = System.Diagnostics.Process.Start(sPath).Id
+                'Start a new process using the name we just killed...
+                Using NewProcess As Process = System.Diagnostics.Process.Start(sPath)
+                    intSaveCAMMasterProcessID = NewProcess.Id
+                End Using
+            End Using
 
         Catch ex As Exception
 
         End Try
 
-        ' Stays -1 if reading the path, killing or starting raised an error.
+        ' Stays -1 if the lookup, reading the path, killing or starting raised an error.
         Return intSaveCAMMasterProcessID
 
     End Function

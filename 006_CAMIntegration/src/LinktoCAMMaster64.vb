@@ -89,17 +89,16 @@ Public Class LinkToCAMMaster64
     End Function
 
     ''' <summary>
-    ''' GetProcessById sits outside the Try, so an ID with no running process throws out of this
-    ''' method.
+    ''' Returns -1 when the ID has no running process or killing or restarting failed.
     ''' </summary>
     Private Function KillCAMMaster64AndStartNew(ByVal intCAMID As Integer) As Integer
 
         Dim intSaveCAMMaster64ProcessID As Integer = -1
 
-        ' Kill the instance of CAMMaster64 that was opened because it blew the darn doors off
-        Dim MyProcess As Process = Process.GetProcessById(intCAMID)
-
         Try
+
+            ' Kill the instance of CAMMaster64 that was opened because it blew the darn doors off
+            Dim MyProcess As Process = Process.GetProcessById(intCAMID)
 
             ' Read before Kill, since an exited process no longer exposes MainModule.
             Dim sPath As String = MyProcess.MainModule.FileName

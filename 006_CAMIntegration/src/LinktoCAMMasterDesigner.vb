@@ -92,10 +92,10 @@ Public Class LinkToCAMMasterDesigner
 
         Dim intSaveCAMMasterProcessID As Integer = -1
 
-        ' Kill the instance of CAMMasterDesigner that was opened because it blew the darn doors off
-        Dim MyProcess As Process = Process.GetProcessById(intCAMID)
-
         Try
+
+            ' Kill the instance of CAMMasterDesigner that was opened because it blew the darn doors off
+            Dim MyProcess As Process = Process.GetProcessById(intCAMID)
 
             ' Must be read before Kill, because MainModule is unavailable after the process exits.
             Dim sPath As String = MyProcess.MainModule.FileName

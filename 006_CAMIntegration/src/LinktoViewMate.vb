@@ -79,16 +79,16 @@ Friend Class LinkToViewMate
     End Function
 
     ''' <summary>
-    ''' GetProcessById is outside the Try, so an ID with no running process throws to the caller.
+    ''' Returns -1 when the ID has no running process or killing or restarting failed.
     ''' </summary>
     Private Function KillViewMateAndStartNew(ByVal intCAMID As Integer) As Integer
 
         Dim intSaveViewMateProcessID As Integer = -1
 
-        ' Kill the instance of ViewMate that was opened because it blew the darn doors off
-        Dim MyProcess As Process = Process.GetProcessById(intCAMID)
-
         Try
+
+            ' Kill the instance of ViewMate that was opened because it blew the darn doors off
+            Dim MyProcess As Process = Process.GetProcessById(intCAMID)
 
             ' Taken before Kill, since MainModule cannot be read from an exited process.
             Dim sPath As String = MyProcess.MainModule.FileName
