@@ -408,7 +408,7 @@ namespace TELLERAConnectorLibrary
             // COLOR below.
             if (CurrentModel.OriginalLayerList.Count > 0)
             {
-                for (int i = 1; i < CurrentModel.OriginalLayerList.Count; i++)
+                for (int i = 1; i <= CurrentModel.OriginalLayerList.Count; i++)
                 {
                     // List entry i-1 holds layer i, because the save loop started at layer 1.
                     LayerStruct layer = CurrentModel.OriginalLayerList[i - 1];

@@ -3,7 +3,10 @@ using System.Collections.Generic;
 using System.Linq;
 using System.IO;
 using System.Security.Cryptography;
+using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
+using System.Collections.ObjectModel;
+using System.Reflection;
 using TELLERAFileSystem;
 using CAMIntegration;
 using System.Diagnostics;
@@ -182,6 +185,9 @@ namespace TELLERAConnectorLibrary
          * */
         public void Save()
         {
+            // The model is written beside the saved file and takes its place only once whole, so a
+            // failed save keeps the prior file; the error goes on to the caller.
+            string newFilePath = FilePath + ".new";
             try
             {
                 if (this.CurrentModel.SmartComponents.Count > 0)
@@ -197,7 +203,7 @@ namespace TELLERAConnectorLibrary
                         aesAlg.Key = data;
                         aesAlg.GenerateIV();
 
-                        using (FileStream fs = new FileStream(FilePath, FileMode.Create))
+                        using (FileStream fs = new FileStream(newFilePath, FileMode.Create))
                         {
                             fs.Write(aesAlg.IV, 0, aesAlg.IV.Length);
                             using (CryptoStream cryptoStream = new CryptoStream(fs, aesAlg.CreateEncryptor(), CryptoStreamMode.Write))
@@ -207,6 +213,10 @@ namespace TELLERAConnectorLibrary
                             fs.Close();
                         }
                     }
+                    if (File.Exists(FilePath))
+                        File.Replace(newFilePath, FilePath, null);
+                    else
+                        File.Move(newFilePath, FilePath);
                     //*Generetes Fingerprint
                     modelFingerprint = GetSha256FromSerializeModel(jsonBytes);
                     //Exports components
@@ -216,10 +226,11 @@ namespace TELLERAConnectorLibrary
             catch (Exception ex)
             {
                 Console.WriteLine("Error al guardar datos: " + ex.Message);
-                if (File.Exists(FilePath))
+                if (File.Exists(newFilePath))
                 {
-                    File.Delete(FilePath);
+                    File.Delete(newFilePath);
                 }
+                throw;
             }
         }
 
@@ -229,7 +240,7 @@ namespace TELLERAConnectorLibrary
             using (MemoryStream memoryStream = new MemoryStream())
             {
                 BinaryFormatter binaryFormatter = new BinaryFormatter();
-                binaryFormatter.Serialize(memoryStream, CurrentModel);
+                binaryFormatter.Serialize(memoryStream, model);
                 jsonBytes = memoryStream.ToArray();
             }
             return jsonBytes;
@@ -238,13 +249,13 @@ namespace TELLERAConnectorLibrary
         public string GetSha256FromSerializeModel(Object model)
         {
             byte[] data = System.Security.Cryptography.SHA256.Create().ComputeHash(GetBytesFromSerializeModel(model));
-            return System.Text.Encoding.UTF8.GetString(data);
+            return BitConverter.ToString(data).Replace("-", "");
         }
         //Computes a fingerprint from binary serialization
         private string GetSha256FromSerializeModel(byte[] bytes)
         {
             byte[] data = System.Security.Cryptography.SHA256.Create().ComputeHash(bytes);
-            return System.Text.Encoding.UTF8.GetString(data);
+            return BitConverter.ToString(data).Replace("-", "");
         }
 
 
@@ -274,7 +285,7 @@ namespace TELLERAConnectorLibrary
 
                             using (CryptoStream cryptoStream = new CryptoStream(fs, aesAlg.CreateDecryptor(), CryptoStreamMode.Read))
                             {
-                                PCBModel model = (PCBModel)new BinaryFormatter().Deserialize(cryptoStream);
+                                PCBModel model = (PCBModel)new BinaryFormatter { Binder = new ModelFileBinder() }.Deserialize(cryptoStream);
                                 if (model != null)
                                 {
                                     Instance.CurrentModel = model;
@@ -290,6 +301,38 @@ namespace TELLERAConnectorLibrary
             catch (Exception ex)
             {
                 Console.WriteLine("Error al cargar datos: " + ex.Message);
+            }
+        }
+
+        /// <summary>
+        /// Lets the model file name only the model's own types and the values and collections
+        /// they hold; any other type stops the load.
+        /// </summary>
+        private sealed class ModelFileBinder : SerializationBinder
+        {
+            private static readonly Assembly[] Assemblies = { typeof(object).Assembly, typeof(ObservableCollection<>).Assembly, typeof(HashSet<>).Assembly,
+                typeof(PCBModel).Assembly };
+            private static readonly Type[] Collections = { typeof(List<>), typeof(Dictionary<,>), typeof(HashSet<>), typeof(Collection<>),
+                typeof(ObservableCollection<>), typeof(ObservableCollection<>).GetNestedType("SimpleMonitor", BindingFlags.NonPublic), typeof(KeyValuePair<,>),
+                typeof(Nullable<>) };
+
+            public override Type BindToType(string assemblyName, string typeName)
+            {
+                Type type = Type.GetType(typeName + ", " + assemblyName, name => Assemblies.FirstOrDefault(a => a.GetName().Name == name.Name), null, false);
+                if (type == null || !IsModelType(type))
+                    throw new SerializationException("The model file holds a type that is not the model's: " + typeName);
+                return type;
+            }
+
+            private static bool IsModelType(Type type)
+            {
+                if (type.IsArray)
+                    return IsModelType(type.GetElementType());
+                // The dictionaries and sets keep their default equality comparers.
+                if (type.IsGenericType)
+                    return (Collections.Contains(type.GetGenericTypeDefinition()) || type.Assembly == typeof(object).Assembly && type.Name.EndsWith("EqualityComparer`1"))
+                        && type.GetGenericArguments().All(IsModelType);
+                return type.Assembly == typeof(PCBModel).Assembly || type.IsPrimitive || type == typeof(string) || type == typeof(decimal);
             }
         }
 

@@ -265,11 +265,14 @@ namespace TELLERAConnector.Tests
         public void J28_DarkAndColourModesLayersBySideAndEvents()
         {
             SetUpBoard();
+            // The banner text layer, the last one saved, has a colour of the user's.
+            Layer.SetColor(cam, model.LayerNumbers.ViewDescriptionText, 3);
             connector.SaveOriginalLayerState();
             connector.SwitchLayers2DarkMode();
             Assert.Equal(new[] { 7, 8, 7 }, new[] { 1, 3, 5 }.Select(l => Layer.GetColor(cam, l)));
             connector.SwitchLayers2ColorMode();
             Assert.Equal(new[] { 2, 8, 9 }, new[] { 1, 3, 5 }.Select(l => Layer.GetColor(cam, l)));
+            Assert.Equal(model.OriginalLayerList.Select(l => l.Color), model.OriginalLayerList.Select(l => Layer.GetColor(cam, l.Number)));
 
             connector.ShowLayersBySide(PCBLayer.Side.Bottom);
             Assert.Equal(new[] { false, false, true, true }, new[] { 1, 3, 5, 6 }.Select(l => Layer.IsVisible(cam, l)));
@@ -337,6 +340,11 @@ namespace TELLERAConnector.Tests
             connector.SetCurrentModel(new PCBModel());
             connector.Save();
             Assert.False(File.Exists(connector.GetFilePath()));
+            // A model file that cannot be written is the caller's error to see.
+            connector.SetCurrentModel(model);
+            Directory.CreateDirectory(connector.GetFilePath());
+            Assert.ThrowsAny<IOException>(() => connector.Save());
+            Directory.Delete(connector.GetFilePath());
         }
     }
 }
