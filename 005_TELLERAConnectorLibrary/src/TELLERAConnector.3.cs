@@ -97,9 +97,9 @@ namespace TELLERAConnectorLibrary
         /// <summary>
         /// Selects the items on sourceLayer that intersect a square of side offset (in mm) centred
         /// on X, Y. For example, offset 1.0 gives a frame from to X+0.5 mm, converted to
-        /// display units. mode "New" starts from an empty selection. Other modes first keep the
-        /// existing selection on a scratch layer, and "Remove" then deletes the hit items from that
-        /// kept set.
+        /// the model's units, those of X and Y. mode "New" starts from an empty selection. Other
+        /// modes first keep the existing selection on a scratch layer, and "Remove" then deletes
+        /// the hit items from that kept set.
         /// </summary>
         public void VM_SelectOnXY(string mode, double X, double Y, int sourceLayer, double offset)
         {
@@ -121,7 +121,7 @@ namespace TELLERAConnectorLibrary
             else
                 Layer.MakeOnlyVisible(CAMObject, visibleLayerRight + ", " + sourceLayer);
 
-            var rad = Utility.MeasurementUnit_ConvertValue(offset, "mm", Display.Units(CAMObject));
+            var rad = Utility.MeasurementUnit_ConvertValue(offset, "mm", CurrentModel.Units);
 
             Display.DrawFrame(CAMObject,
                 X - (rad / 2),
@@ -289,15 +289,15 @@ namespace TELLERAConnectorLibrary
                 Selection.Clear(CAMObject);
                 Layer.SetCurrent(CAMObject, workingLayer);
 
-                // Every list entry with the same designator is updated, so duplicates stay in
-                // step.
+                // Every list entry with the same designator is updated with the outcome, so
+                // duplicates stay in step.
                 CurrentWorkingArea.ListComponents
                     .Where(x => x.ReferenceDesignator == smartComponent.ReferenceDesignator)
                     .ToList()
                     .ForEach(x =>
                     {
-                        x.Identified = "Identified";
-                        x.CAMRefDes = "None";
+                        x.Identified = isComponentIdentified ? "Identified" : "Not Identified";
+                        x.CAMRefDes = isComponentIdentified ? "None" : "";
                     });
 
                 // Cascading to parts with the same part number happens only after a successful

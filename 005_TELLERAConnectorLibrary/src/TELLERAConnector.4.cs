@@ -49,7 +49,9 @@ namespace TELLERAConnectorLibrary
 
                     for (int i = 0; i < smartComponent.Locations.Count; i++)
                     {
-                        smartComponent.Pads.Add(new List<PCBElement>());
+                        // One list per location, made on the first pad's pass.
+                        if (smartComponent.Pads.Count <= i)
+                            smartComponent.Pads.Add(new List<PCBElement>());
 
                         // The duplicate test compares the centres as text made by ToString, so a
                         // pad is skipped only when AllPads already holds the exact same strings on
@@ -83,7 +85,7 @@ namespace TELLERAConnectorLibrary
                 CAMIntegration.Layer.Delete(CAMObject, tmpLayer, true);
                 CAMIntegration.Layer.SetVisibility(CAMObject, tmpLayer, false);
 
-                if (smartComponent.BomElement.SolderingTech == "THT")
+                if (smartComponent.BomElement.SolderingTech == "THT" && smartComponent.Pads.Count > 0)
                 {
                     // Multiplying ISide by -1 takes the pad layer of the opposite side. There the
                     // same through-hole coordinates are selected, and the positions they return
@@ -212,7 +214,7 @@ namespace TELLERAConnectorLibrary
                 // UndiscoveredSpotHeight is drawn instead, on the component layer of the side.
                 if (!this.ConvertPad2Component(smartComp, xMark, yMark, false, true))
                 {
-                    this.AddCustomComponentSpot(smartComponent.FirstLocation.D_LocationX, smartComponent.FirstLocation.D_LocationY, smartComponent.ReferenceDesignator, (smartComponent.PnpElement.ISide == 1 ? GetTopComponentLayerNumber() : GetBottomComponentLayerNumber()), UndiscoveredSpotHeight, 0);
+                    this.AddCustomComponentSpot(smartComp.FirstLocation.D_LocationX, smartComp.FirstLocation.D_LocationY, smartComp.ReferenceDesignator, (smartComp.PnpElement.ISide == 1 ? GetTopComponentLayerNumber() : GetBottomComponentLayerNumber()), UndiscoveredSpotHeight, 0);
                 }
             }
         }   //ConvertSimilarPartNumber

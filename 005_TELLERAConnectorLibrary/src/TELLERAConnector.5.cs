@@ -417,9 +417,7 @@ namespace TELLERAConnectorLibrary
                     if (!CurrentModel.OdbPP && layerInfo[CurrentModel.LayerNumbers.BottomComponent].Name != "BottomComponents")
                         Layer.SetName(CAMObject, CurrentModel.LayerNumbers.BottomComponent, "BottomComponents");
 
-                    // The type check compares against "CMU" while the value set is "CML". Only a
-                    // layer whose type is not CMU gets retyped.
-                    if (layerInfo[CurrentModel.LayerNumbers.BottomComponent].Type != "CMU")
+                    if (layerInfo[CurrentModel.LayerNumbers.BottomComponent].Type != "CML")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomComponent, "CML");
 
                     if (layerInfo[CurrentModel.LayerNumbers.BottomComponent].Color != 10)

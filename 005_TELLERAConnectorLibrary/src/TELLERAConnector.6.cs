@@ -940,8 +940,11 @@ namespace TELLERAConnectorLibrary
                         }
                     }
                 }
-                catch (Exception)
+                catch (Exception ex)
                 {
+                    // A conflict left half solved gives no footprint rather than a wrong one.
+                    ExtractedLocations.Clear();
+                    if (logCallback != null) { logCallback("ERROR", "ExtractPads4ComponentMPN: " + ex.Message, ex.StackTrace); }
                 }
 
                 // Making the pad layer current before SelectClosest confines the proximity picks

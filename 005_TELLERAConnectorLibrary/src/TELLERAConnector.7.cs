@@ -25,6 +25,7 @@ namespace TELLERAConnectorLibrary
                  : (smartComponent.PnpElement.ISide == -1) ? GetBottomComponentLayerNumber() : 0;
 
             //Enable Smart Layer
+            var isSmartLayerVisible = Layer.IsVisible(CAMObject, smartLayerNumber);
             Layer.SetVisibility(CAMObject, smartLayerNumber, true);
 
             //Select components from smart layer
@@ -105,9 +106,18 @@ namespace TELLERAConnectorLibrary
 
                 ReplicateSmartComponent(smartComponent);
             }
+            else
+            {
+                // When conversion fails, the replicated pads are deleted so they do not
+                // stay on the highlighted layer.
+                Selection.DeleteSelected(CAMObject);
+            }
 
             //restore visible status for smart layer
-            Layer.SetVisibility(CAMObject, smartLayerNumber, false);
+            if (!isSmartLayerVisible)
+            {
+                Layer.SetVisibility(CAMObject, smartLayerNumber, false);
+            }
 
         }
 
@@ -195,7 +205,8 @@ namespace TELLERAConnectorLibrary
         /// </summary>
         private void ExcludePadsFromThtComponents(SmartComponent smartComponent)
         {
-            if (smartComponent.BomElement?.SolderingTech == "THT")
+            // A part with no pad list has no pads to look under.
+            if (smartComponent.BomElement?.SolderingTech == "THT" && smartComponent.Pads.Count > 0)
             {
                 var otherLayerNumber = GetPadComponentLayer(smartComponent.PnpElement.ISide * -1);
                 if (otherLayerNumber > 0)
@@ -339,9 +350,9 @@ namespace TELLERAConnectorLibrary
                 var mpnList = GetAllManufacturerPartNo();
 
                 // Progress share of one MPN inside this phase. Example: 6 steps and 10 MPNs give
-                // 100/6/10, about 1.67 per MPN. With zero steps or an empty list this divides a
-                // double by zero and gives Infinity instead of throwing.
-                var single_step = (double)100 / PROCESS_STEPS / mpnList.Count;
+                // 100/6/10, about 1.67 per MPN. With zero steps the share is 0, as
+                // CalculateProgress then reports 100; an empty list never uses it.
+                var single_step = PROCESS_STEPS == 0 ? 0 : (double)100 / PROCESS_STEPS / mpnList.Count;
 
                 //create pad list from not discovered components
                 foreach (var MPN in mpnList)

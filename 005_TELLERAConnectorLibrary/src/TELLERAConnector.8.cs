@@ -129,9 +129,8 @@ namespace TELLERAConnectorLibrary
                 // current.Count stands for the spaces needed between the words already on the line
                 // plus the one before the new word. For example, with maxLen 10, "ab cd" (length
                 // 4, 2 words) plus "efgh" gives 4 + 4 + 2 = 10, which still fits. A single word
-                // longer than maxLen still gets a line of its own. If the first word already
-                // overflows, an empty line is emitted before it.
-                if (currentLength + word.Length + current.Count > maxLen)
+                // longer than maxLen still gets a line of its own.
+                if (current.Count > 0 && currentLength + word.Length + current.Count > maxLen)
                 {
                     lines.Add(CenterLine(current, maxLen));
                     current.Clear();
@@ -307,7 +306,7 @@ namespace TELLERAConnectorLibrary
 
                 sv = new SmartView
                 {
-                    Hash = Utility.ComputeSha256Hash(item.Name),
+                    Hash = Utility.ComputeSha256Hash(item.Name + Guid.NewGuid().ToString()),
                     Name = item.Name,
                     Description = item.Description,
                     SmartFilterList = sfl,

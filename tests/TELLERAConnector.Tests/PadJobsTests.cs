@@ -171,6 +171,39 @@ namespace TELLERAConnector.Tests
         }
 
         [Fact]
+        public void J22_APartThatFailsIsReportedAndMarkedWhereItStands()
+        {
+            connector.SetUpLayers(true);
+            // X2's second placement holds a pad of C1, X2 being far from it: the conflict cannot be
+            // solved on X2's first pad list, which is an error, and C1 gets no footprint.
+            Add("X2", "OTHER", 2000, 2000, 0);
+            SmartComponent x2 = model.SmartComponents["X2"];
+            x2.Locations.Add(new PCBElementLocation { X = "600", Y = "360" });
+            x2.Pads.Add(new List<PCBElement> { new PCBElement { centerX = "2000", centerY = "2030", layer = 2 } });
+            x2.Pads.Add(new List<PCBElement> { new PCBElement { centerX = "600", centerY = "330", layer = 2 } });
+            connector.AutoIdentifyMPNPads("CAP-100N", (level, message, detail) => log.Add(level + " " + message));
+            Assert.Contains(log, l => l.StartsWith("ERROR ExtractPads4ComponentMPN"));
+            Assert.Empty(model.SmartComponents["C1"].Pads);
+
+            // R2 is recorded at 45 degrees, so R1's footprint turned onto it finds no pads: R2's
+            // spot and label stand at R2, none at R1.
+            connector.AutoIdentifyMPNPads("RES-10K");
+            model.SmartComponents["R2"].IsCAMComponent = true;
+            model.SmartComponents["R2"].PnpElement.Orientation = "45";
+            connector.ConvertSimilarPartNumber(model.SmartComponents["R1"], 0, 0);
+            Layer.MakeOnlyVisible(cam, model.LayerNumbers.TopComponent.ToString());
+            Selection.SelectLayer(cam, model.LayerNumbers.TopComponent, "New");
+            Assert.Equal(new[] { "300 598", "300 605" }, Utility.ParseCenterElementLocation(Selection.GetElementSelectedCenter(cam, model.Units))
+                .Select(l => N(l.D_LocationX) + " " + N(l.D_LocationY)).Distinct().OrderBy(c => c));
+
+            // C1 made from the outline, which holds no pads, is not recognised, and its row says so.
+            Layer.SetVisibility(cam, 4, true);
+            Selection.SelectLayer(cam, 4, "New");
+            Assert.False(connector.ConvertPad2Component(model.SmartComponents["C1"], 0, 0, false, false));
+            Assert.Equal("Not Identified", connector.CurrentWorkingArea.ListComponents.Single(r => r.ReferenceDesignator == "C1").Identified);
+        }
+
+        [Fact]
         public void ErrorPaths_NoPadsUnderAPartEmptyBomSizeSharedPadsUnknownPart()
         {
             connector.SetUpLayers(true);
@@ -189,7 +222,13 @@ namespace TELLERAConnector.Tests
             connector.AutoIdentifySmartComponentPads(model.SmartComponents["C1"]);
             Assert.Empty(model.SmartComponents["C1"].Pads);
 
+            // A through-hole part with no placement gets no pads, the others theirs.
+            Add("R3", "RES-10K", 0, 0, 0);
+            model.SmartComponents["R3"].Locations.Clear();
+            model.SmartComponents["R3"].BomElement.SolderingTech = "THT";
+            connector.RebuildIndexAlgorithm();
             connector.AutoIdentifyMPNPads("RES-10K");
+            Assert.Empty(model.SmartComponents["R3"].Pads);
             Add("X1", "RES-ALT", 300, 300, 0);
             connector.AutoIdentifySmartComponentPads(model.SmartComponents["X1"]);
             // Pads that R1 holds already are X1's too, marked as shared.
