@@ -169,12 +169,13 @@ Namespace CAMHost
         End Sub
 
         ''' <summary>Makes a custom pad of the frame's size and removes the frame; 0 when no frame is
-        ''' drawn. The pad replaces the current D code, or else takes a new D code one past the
-        ''' highest in use.</summary>
+        ''' drawn. The pad replaces the current D code, or else takes a new D code: the current one
+        ''' when nothing uses it yet, otherwise one past the highest in use.</summary>
         Public Function BuildCustomFromFrame(replaceDCode As Boolean) As Integer
             If Not HostModel.FrameVisible Then Return 0
             Dim f = HostModel.Frame
-            Dim dCode = If(replaceDCode, HostModel.CurrentDCode, HostModel.DCodeSizes.Keys.Concat({HostModel.CurrentDCode}).Max() + 1)
+            Dim used = HostModel.DCodeSizes.Keys.Concat(HostModel.Elements.Select(Function(e) e.DCode))
+            Dim dCode = If(replaceDCode OrElse Not used.Contains(HostModel.CurrentDCode), HostModel.CurrentDCode, used.Max() + 1)
             HostModel.DCodeSizes(dCode) = {f(2) - f(0), f(3) - f(1)}
             HostModel.Frame = Nothing
             HostModel.FrameVisible = False
