@@ -346,6 +346,9 @@ namespace TeldeVan.Comm.WebFile
             wargs.serverDir = sourceDir;
             wargs.direction = FileDirection.Download;
             WorkerDownloadFile(wargs);
+            // Whatever the outcome, the transfer's progress form goes with it.
+            if (showDialogs)
+                progressThread.Abort();
         }
 
         //Asynch upload of a file in chunks from user to server specified directory
@@ -424,6 +427,9 @@ namespace TeldeVan.Comm.WebFile
             wargs.filename = fullFilePath;
             wargs.direction = FileDirection.Upload;
             WorkerUploadFile(wargs);
+            // Whatever the outcome, the transfer's progress form goes with it.
+            if (showDialogs)
+                progressThread.Abort();
         }
 
         //Synchonous Get Server File Directory
@@ -1083,8 +1089,6 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                progressThread.Abort();
-                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1110,8 +1114,6 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                progressThread.Abort();
-                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1207,8 +1209,6 @@ namespace TeldeVan.Comm.WebFile
                                         {
                                         }
                                         transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                        progressThread.Abort();
-                                        transferForm = null;
                                         cancelTransfer = true;
                                         return false;
                                     }
@@ -1243,8 +1243,6 @@ namespace TeldeVan.Comm.WebFile
                                         {
                                         }
                                         transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                        progressThread.Abort();
-                                        transferForm = null;
                                         cancelTransfer = true;
                                         return false;
                                     }
@@ -1291,11 +1289,6 @@ namespace TeldeVan.Comm.WebFile
                 }
                 catch
                 {
-                }
-                if (showDialogs)
-                {
-                    progressThread.Abort();
-                    transferForm = null;
                 }
                 return (false);
             }
@@ -1625,8 +1618,6 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                progressThread.Abort();
-                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1651,8 +1642,6 @@ namespace TeldeVan.Comm.WebFile
                             else
                             {
                                 transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                progressThread.Abort();
-                                transferForm = null;
                                 cancelTransfer = true;
                                 return (false);
                             }
@@ -1749,8 +1738,6 @@ namespace TeldeVan.Comm.WebFile
                                 else
                                 {
                                     transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                    progressThread.Abort();
-                                    transferForm = null;
                                     cancelTransfer = true;
                                     return (false);
                                 }
@@ -1776,8 +1763,6 @@ namespace TeldeVan.Comm.WebFile
                                 else
                                 {
                                     transferForm.UpdateStatus("Transfer failed", progressPercent);
-                                    progressThread.Abort();
-                                    transferForm = null;
                                     cancelTransfer = true;
                                     return (false);
                                 }
@@ -1811,11 +1796,6 @@ namespace TeldeVan.Comm.WebFile
                 }
                 catch
                 {
-                }
-                if (showDialogs)
-                {
-                    progressThread.Abort();
-                    transferForm = null;
                 }
                 return (false);
             }
