@@ -248,8 +248,7 @@ namespace TELLERAConnectorLibrary
         //Computes a fingerprint from the model
         public string GetSha256FromSerializeModel(Object model)
         {
-            byte[] data = System.Security.Cryptography.SHA256.Create().ComputeHash(GetBytesFromSerializeModel(model));
-            return BitConverter.ToString(data).Replace("-", "");
+            return GetSha256FromSerializeModel(GetBytesFromSerializeModel(model));
         }
         //Computes a fingerprint from binary serialization
         private string GetSha256FromSerializeModel(byte[] bytes)
