@@ -15,7 +15,7 @@ namespace CAMMaster
 		[MarshalAs(UnmanagedType.ByValArray, SizeConst=8, ArraySubType=(UnmanagedType)80)]
 		public byte[] Data4;
 	}
-	[ComImport, TypeLibType((short) 4096), InterfaceType((short) 2), Guid("265440DC-D089-4345-B982-0CAA65D64A9F")]
+	[ComImport, TypeLibType(TypeLibTypeFlags.FDispatchable), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), Guid("265440DC-D089-4345-B982-0CAA65D64A9F")]
 	public interface IEvents
 	{
 		/// <summary>
