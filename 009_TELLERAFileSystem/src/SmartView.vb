@@ -269,14 +269,14 @@ Public Class SmartView
 
                         'IDENTIFIED
                         If smartFilters.ContainsKey("identified") Then
-                            Dim am As String = smartFilters("identified")
-                            If Not am = "" And Not am = "All" Then 'If ALL it's selected, don't apply filter
+                            Dim identified As String = smartFilters("identified")
+                            If Not identified = "" And Not identified = "All" Then 'If ALL it's selected, don't apply filter
 
-                                If am = "Yes" And componentFound.IsCAMComponent = False Then
+                                If identified = "Yes" And componentFound.IsCAMComponent = False Then
                                     'If the filter is set to Identified and the component is set as NOT Identified, exclude the component
                                     Continue For
 
-                                ElseIf am = "No" And componentFound.IsCAMComponent = True Then
+                                ElseIf identified = "No" And componentFound.IsCAMComponent = True Then
                                     'If the filter is set to NOT Identified and the component is set as IDENTIFIED, exclude the component
                                     Continue For
 
