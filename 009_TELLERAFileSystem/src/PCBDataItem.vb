@@ -95,7 +95,7 @@ New Regex("^(?<p>\D+)?(?<n>\d+)$", RegexOptions.Compiled)
     item.Internal_PN = sComponent.BomElement?.Internal_PN
     ' ISide 0, 1 and -1 map to Both, Top and Bottom. Other values, or no PnP element, give "Not
     ' Available".
-    item.PCBSide = If(sComponent.PnpElement Is Nothing, "Not Available", CStr(IIf(sComponent.PnpElement.ISide = 0, "Both", IIf(sComponent.PnpElement.ISide = 1, "Top", IIf(sComponent.PnpElement.ISide = -1, "Bottom", "Not Available")))))
+    item.PCBSide = If(sComponent.PnpElement Is Nothing, "Not Available", CStr(IIf(sComponent.PnpElement.ISide = PCBLayer.Side.Both, "Both", IIf(sComponent.PnpElement.ISide = PCBLayer.Side.Top, "Top", IIf(sComponent.PnpElement.ISide = PCBLayer.Side.Bottom, "Bottom", "Not Available")))))
     item.SolderingTech = IIf(If(sComponent.BomElement?.ManufacturerPartNo?.Trim()?.Length, 0) = 0, "", sComponent.BomElement?.SolderingTech)
     item.WebUrl = sComponent.BomElement?.WebUrl
     item.ReferenceDesignator = sComponent.ReferenceDesignator

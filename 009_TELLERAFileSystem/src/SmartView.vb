@@ -236,11 +236,11 @@ Public Class SmartView
                                 ' "Known" keeps only components with a part number that is neither
                                 ' empty nor "NO PART NUMBER". "Unknown" keeps the rest. A missing
                                 ' BomElement counts as no part number.
-                                If (String.IsNullOrEmpty(componentFound.BomElement?.ManufacturerPartNo) Or componentFound.BomElement?.ManufacturerPartNo = "NO PART NUMBER") And ("Known" = production_part) Then
+                                If (String.IsNullOrEmpty(componentFound.BomElement?.ManufacturerPartNo) Or componentFound.BomElement?.ManufacturerPartNo = PCBDataItem.NoMPNLabel) And ("Known" = production_part) Then
                                     'If the component has not a part number and the filter is set to "Known", the component is NOT a "Known" components so exclude the component
                                     Continue For
 
-                                ElseIf (Not String.IsNullOrEmpty(componentFound.BomElement?.ManufacturerPartNo) And Not componentFound.BomElement?.ManufacturerPartNo = "NO PART NUMBER") And ("Unknown" = production_part) Then
+                                ElseIf (Not String.IsNullOrEmpty(componentFound.BomElement?.ManufacturerPartNo) And Not componentFound.BomElement?.ManufacturerPartNo = PCBDataItem.NoMPNLabel) And ("Unknown" = production_part) Then
                                     'If the component has a part number and the filter is set to "Unknown", the component is NOT an "Unknown" components so exclude the component
                                     Continue For
 
