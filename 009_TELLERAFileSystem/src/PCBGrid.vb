@@ -169,8 +169,8 @@ Public Class PCBGrid
                 .Cols = 1,
                 .Cells = singleCells,
                 .MasterCell = singleCellArea,
-                .OffsetX = 0L,
-                .OffsetY = 0L
+                .OffsetX = 0,
+                .OffsetY = 0
             }
         End If
         Dim finalCells(finalRows - 1, finalCols - 1) As SinglePCBArea

@@ -106,7 +106,7 @@ Imports System.Collections.ObjectModel
         Get
             ' With no locations, this returns a fresh location at 0,0 on layer 0 that is not added
             ' to Locations. IIf evaluates both branches, so that default is built on every call.
-            Return IIf(m_Locations.Count = 0, New PCBElementLocation With {.X = CStr(0), .Y = CStr(0), .LayerNumber = 0}, m_Locations.FirstOrDefault())
+            Return IIf(m_Locations.Count = 0, New PCBElementLocation With {.X = "0", .Y = "0", .LayerNumber = 0}, m_Locations.FirstOrDefault())
         End Get
     End Property
 
