@@ -34,7 +34,7 @@ Public Class PCBGrid
         Dim patternGroups As New Dictionary(Of String, List(Of CellPatternInfo))
         Dim cellMatrix(rows - 1, cols - 1) As String
 
-        ' Βήμα 7: Συλλογή, αποθήκευση και ομαδοποίηση κελιών
+        ' Συλλογή, αποθήκευση και ομαδοποίηση κελιών
         For r As Integer = 0 To rows - 1
             For c As Integer = 0 To cols - 1
                 Dim centerX = xLimits(0) + (c * offsetX)
@@ -70,7 +70,7 @@ Public Class PCBGrid
             Next
         Next
 
-        ' Βήμα 8: Εύρεση του μεγαλύτερου ορθογωνίου που αποτελείται από τα πολυπληθέστερα κελιά
+        ' Εύρεση του μεγαλύτερου ορθογωνίου που αποτελείται από τα πολυπληθέστερα κελιά
         If patternGroups.Count = 0 Then
             Return Nothing
         End If
@@ -226,7 +226,7 @@ Public Class PCBGrid
         If points Is Nothing OrElse pnpList Is Nothing OrElse points.Count < 2 OrElse pnpList.Count < 2 Then Return Nothing
 
         ' ====================================================================
-        ' --- ΜΕΡΟΣ 1: ΠΛΗΡΗΣ ΠΡΟΣΑΡΜΟΓΗ ΤΗΣ ΛΟΓΙΚΗΣ ΕΛΕΓΧΟΥ ΠΕΡΙΣΤΡΟΦΗΣ ---
+        ' --- ΛΟΓΙΚΗ ΕΛΕΓΧΟΥ ΠΕΡΙΣΤΡΟΦΗΣ ---
         ' ====================================================================
         Dim orientationCounts As New Dictionary(Of Integer, Integer)
         Dim allowedOrientations = New Integer() {0, 90, 180, 270}
@@ -249,7 +249,7 @@ Public Class PCBGrid
 
         Dim preferredAnglesDeg = New List(Of Integer) From {0, 90, 180, 270}
 
-        ' --- ΜΕΡΟΣ 1.2: ΦΙΛΤΡΑΡΙΣΜΑ PnP ΛΙΣΤΑΣ (ΜΕ ΟΛΙΚΗ ΠΡΟΣΤΑΣΙΑ) ---
+        ' --- ΦΙΛΤΡΑΡΙΣΜΑ PnP ΛΙΣΤΑΣ (ΜΕ ΟΛΙΚΗ ΠΡΟΣΤΑΣΙΑ) ---
         Dim filteredPnpForComponents As New List(Of PnPData)
         If isPrimaryMethodViable Then
             ' This filter compares D_Orientation exactly, while the count above rounds with CInt
@@ -266,7 +266,7 @@ Public Class PCBGrid
 
 
         ' ====================================================================
-        ' --- ΜΕΡΟΣ 2: ΥΠΟΛΟΓΙΣΜΟΣ ΖΕΥΓΩΝ (ΚΑΛΟΥΠΙΑ & ΕΞΑΡΤΗΜΑΤΑ) ---
+        ' --- ΥΠΟΛΟΓΙΣΜΟΣ ΖΕΥΓΩΝ (ΚΑΛΟΥΠΙΑ & ΕΞΑΡΤΗΜΑΤΑ) ---
         ' ====================================================================
 
         ' *** ΑΝΑΚΑΛΥΨΗ ΚΑΛΟΥΠΙΩΝ (Πάντα εκτελείται για να βρεθεί το αρχικό offset) ***
@@ -329,7 +329,7 @@ Public Class PCBGrid
         Next
 
         ' ====================================================================
-        ' --- ΜΕΡΟΣ 2.5: ΚΑΙ ΕΔΩ, ΤΟ ΒΗΜΑ ΠΡΟΕΤΟΙΜΑΣΙΑΣ RESCUE ΔΕΔΟΜΕΝΩΝ ---
+        ' --- ΠΡΟΕΤΟΙΜΑΣΙΑ RESCUE ΔΕΔΟΜΕΝΩΝ ---
         ' ====================================================================
         Dim columnIndexPadPairs As New List(Of PadPair)
         ' Pairs of pad pairs are formed by midpoint distance. Their count can grow with the fourth
@@ -352,7 +352,7 @@ Public Class PCBGrid
         Dim offsetVotes As New Dictionary(Of String, Integer)
         Dim offsetResults As New Dictionary(Of String, MatchResult)
 
-        ' --- ΒΗΜΑ 2β.1: ΑΝΤΙΣΤΟΙΧΙΣΗ ΕΞΑΡΤΗΜΑΤΩΝ ΜΕ INDEX-PADPAIRS ---
+        ' --- ΑΝΤΙΣΤΟΙΧΙΣΗ ΕΞΑΡΤΗΜΑΤΩΝ ΜΕ INDEX-PADPAIRS ---
         ' ------------------------------------------------------------------------------------------------
         For Each compPair In componentPairs
             For Each indexPair In columnIndexPadPairs
@@ -368,11 +368,9 @@ Public Class PCBGrid
                 Dim currentOffsetX = matchedPadPair.MidX - CDec(pnpItem.D_LocationX)
                 Dim currentOffsetY = matchedPadPair.MidY - CDec(pnpItem.D_LocationY)
 
-                ' === ΕΔΩ ΕΙΝΑΙ Η ΚΡΙΣΙΜΗ ΑΛΛΑΓΗ - Ο ΣΩΣΤΟΣ ΚΩΔΙΚΑΣ ΚΛΕΙΔΙ ===
                 ' Πρώτα μετατρέπουμε το Decimal σε String με InvariantCulture,
                 ' και μετά το ενώνουμε με το "|"
                 Dim offsetKey = Math.Round(currentOffsetX, 8).ToString(CultureInfo.InvariantCulture) & "|" & Math.Round(currentOffsetY, 8).ToString(CultureInfo.InvariantCulture)
-                ' ====================================================================
 
                 ' Ψηφοφορία
                 If Not offsetVotes.ContainsKey(offsetKey) Then offsetVotes(offsetKey) = 0
@@ -398,7 +396,7 @@ Public Class PCBGrid
             Next
         Next
 
-        ' --- ΒΗΜΑ 2β.2: ΕΠΙΛΟΓΗ ΤΟΥ ΠΙΟ ΔΗΜΟΦΙΛΟΥΣ OFFSET ---
+        ' --- ΕΠΙΛΟΓΗ ΤΟΥ ΠΙΟ ΔΗΜΟΦΙΛΟΥΣ OFFSET ---
         ' ------------------------------------------------------------------------------------
         Dim bestKey As String = Nothing
         Dim maxVotes As Integer = 0
