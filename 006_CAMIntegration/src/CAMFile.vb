@@ -1,5 +1,3 @@
-Imports COMConnect
-
 Public Class CAMFile
     ''' <summary>
     ''' Retrieve current directory path from CAM tool

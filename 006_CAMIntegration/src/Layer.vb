@@ -1,4 +1,3 @@
-Imports CAMIntegration.CoreCAM
 Imports System.ComponentModel
 Imports System.Collections.ObjectModel
 
