@@ -376,7 +376,7 @@ Public Class LayerCatalog
             Dim longerLength As Integer = Math.Max(s1.Length, s2.Length)
             Dim shorterLength As Integer = Math.Min(s1.Length, s2.Length)
             ' Return a high score weighted by the length ratio
-            Return CDbl(shorterLength) / CDbl(longerLength)
+            Return shorterLength / longerLength
         End If
 
         ' Levenshtein distance for character-by-character similarity
@@ -386,7 +386,7 @@ Public Class LayerCatalog
         Dim maxLength As Integer = Math.Max(s1.Length, s2.Length)
 
         ' Convert distance to similarity score (0-1)
-        Return 1.0 - (CDbl(distance) / CDbl(maxLength))
+        Return 1.0 - (distance / maxLength)
     End Function
 
     ''' <summary>

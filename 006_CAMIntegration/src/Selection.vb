@@ -309,7 +309,7 @@ Public Class Selection
     Private Shared Function MeasurementUnit_ConvertValue(valueToConvert As String, strOldUnits As String, strNewUnits As String) As String
         ' The input must use "." as the decimal separator. A parse failure throws here, outside
         ' the Try.
-        Dim dblValue As Double = CDbl(Double.Parse(valueToConvert, CultureInfo.InvariantCulture))
+        Dim dblValue As Double = Double.Parse(valueToConvert, CultureInfo.InvariantCulture)
         Try
             ' Unit names other than inch, mil, mm and cm leave the value unchanged.
             Select Case strOldUnits
@@ -375,7 +375,7 @@ Public Class Selection
         End Try
         ' Always eight decimals with "." as separator. For example, 1 inch to mm gives
         ' "25.40000000".
-        Return dblValue.ToString("F8".ToString(), CultureInfo.InvariantCulture)
+        Return dblValue.ToString("F8", CultureInfo.InvariantCulture)
     End Function
 
     Public Shared Sub SelectComponentByRef(o As CAMObject, refDes As String)
