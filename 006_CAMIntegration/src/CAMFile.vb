@@ -35,9 +35,8 @@ Public Class CAMFile
     ''' Export all layers to ODB file.
     ''' </summary>
     Public Shared Function ExportPackagesODB(ByVal o As CAMObject, ByVal fileName As String) As Boolean
-        Dim returnCode = o.CAM.ExportOnODB(fileName)
         ' CBool turns any nonzero return code into True and zero into False.
-        Return CBool(returnCode)
+        Return CBool(o.CAM.ExportOnODB(fileName))
     End Function
 
     ''' <summary>

@@ -383,7 +383,6 @@ Public Class Selection
     End Sub
 
     Public Shared Function GetSelectedElementCounts(o As CAMObject) As Integer
-        Dim result As Integer = o.CAM.GetSelectionElementCounts()
-        Return result
+        Return o.CAM.GetSelectionElementCounts()
     End Function
 End Class
