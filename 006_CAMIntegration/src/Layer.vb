@@ -739,11 +739,11 @@ Public Class Layer
     '''<param name="o">The  object in CAMObject.vb</param>
     ''' <returns></returns>
     Public Shared Function GetBottomComponentLayerNumber(o As CAMObject, Optional onlyFirstOcurrence As Boolean = True) As Integer
-        Dim layersTop = Layer.FindLayerNumbersByType(o, "CML", onlyFirstOcurrence)
+        Dim layersBottom = Layer.FindLayerNumbersByType(o, "CML", onlyFirstOcurrence)
 
         ' This returns the lowest layer typed "CML", or 0 when there is none. Any further matches
         ' in the collection are dropped.
-        Return If(layersTop.Count > 0, layersTop(0), 0)
+        Return If(layersBottom.Count > 0, layersBottom(0), 0)
 
     End Function
 

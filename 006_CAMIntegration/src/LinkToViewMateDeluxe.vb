@@ -25,8 +25,8 @@ Public Class LinkToViewMateDeluxe
         intCAMProcessID = CAM.GetProcessID()
         Try
 
-            Dim LinkToCAMPro As New LinkToViewMateDeluxe
-            Dim intLinkedProcessId As Integer = LinkToCAMPro.LinkUp(intCAMProcessID)
+            Dim link As New LinkToViewMateDeluxe
+            Dim intLinkedProcessId As Integer = link.LinkUp(intCAMProcessID)
             If intLinkedProcessId <> intCAMProcessID Then
                 AC = New TeldeVan.COMConnect.AccessCAM
                 CAM = New ViewMateDeluxe.Tool

@@ -25,8 +25,8 @@ Friend Class LinkToViewMatePRO
         intCAMProcessID = CAM.GetProcessID()
         Try
 
-            Dim LinkToCAMProPro As New LinkToViewMatePRO
-            Dim intLinkedProcessId As Integer = LinkToCAMProPro.LinkUp(intCAMProcessID)
+            Dim link As New LinkToViewMatePRO
+            Dim intLinkedProcessId As Integer = link.LinkUp(intCAMProcessID)
             If intLinkedProcessId <> intCAMProcessID Then
                 AC = New TeldeVan.COMConnect.AccessCAM
                 CAM = New ViewMatePro.ToolClass

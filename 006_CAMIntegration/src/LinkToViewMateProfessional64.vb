@@ -12,8 +12,8 @@ Public Class LinkToViewMateProfessional64
         CAM.Minimize(IsFalse)
         intCAMProcessID = CAM.GetProcessID()
         Try
-            Dim LinkToCAMPro As New LinkToViewMateProfessional64
-            Dim intLinkedProcessId As Integer = LinkToCAMPro.LinkUp(intCAMProcessID)
+            Dim link As New LinkToViewMateProfessional64
+            Dim intLinkedProcessId As Integer = link.LinkUp(intCAMProcessID)
             ' A different ID, including -1 from a failed restart, means the old handle no longer
             ' fits.
             If intLinkedProcessId <> intCAMProcessID Then

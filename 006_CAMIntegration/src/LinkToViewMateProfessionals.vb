@@ -12,8 +12,8 @@ Public Class LinkToViewMateProfessionals
         CAM.Minimize(IsFalse)
         intCAMProcessID = CAM.GetProcessID()
         Try
-            Dim LinkToCAMPro As New LinkToViewMateProfessionals
-            Dim intLinkedProcessId As Integer = LinkToCAMPro.LinkUp(intCAMProcessID)
+            Dim link As New LinkToViewMateProfessionals
+            Dim intLinkedProcessId As Integer = link.LinkUp(intCAMProcessID)
             If intLinkedProcessId <> intCAMProcessID Then
                 AC = New TeldeVan.COMConnect.AccessCAM
                 CAM = New ViewMateProfessional.ToolClass
