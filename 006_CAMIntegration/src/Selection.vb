@@ -316,58 +316,42 @@ Public Class Selection
                 Case "inch"
                     Select Case strNewUnits
                         Case "inch"
-                            Exit Select
                         Case "mil"
                             dblValue *= 1000
-                            Exit Select
                         Case "mm"
                             dblValue *= 25.4
-                            Exit Select
                         Case "cm"
                             dblValue *= 2.54
-                            Exit Select
                     End Select
                 Case "mil"
                     Select Case strNewUnits
                         Case "inch"
                             dblValue /= 1000
-                            Exit Select
                         Case "mil"
-                            Exit Select
                         Case "mm"
                             dblValue *= 0.0254
-                            Exit Select
                         Case "cm"
                             dblValue *= 0.00254
-                            Exit Select
                     End Select
                 Case "mm"
                     Select Case strNewUnits
                         Case "inch"
                             dblValue /= 25.4
-                            Exit Select
                         Case "mil"
                             dblValue /= 0.0254
-                            Exit Select
                         Case "mm"
-                            Exit Select
                         Case "cm"
                             dblValue /= 10
-                            Exit Select
                     End Select
                 Case "cm"
                     Select Case strNewUnits
                         Case "inch"
                             dblValue /= 2.54
-                            Exit Select
                         Case "mil"
                             dblValue /= 0.00254
-                            Exit Select
                         Case "mm"
                             dblValue *= 10
-                            Exit Select
                         Case "cm"
-                            Exit Select
                     End Select
             End Select
         Catch ex As Exception
