@@ -309,65 +309,49 @@ Public Class Selection
     Private Shared Function MeasurementUnit_ConvertValue(valueToConvert As String, strOldUnits As String, strNewUnits As String) As String
         ' The input must use "." as the decimal separator. A parse failure throws here, outside
         ' the Try.
-        Dim dblValue As Double = CDbl(Double.Parse(valueToConvert, CultureInfo.InvariantCulture))
+        Dim dblValue As Double = Double.Parse(valueToConvert, CultureInfo.InvariantCulture)
         Try
             ' Unit names other than inch, mil, mm and cm leave the value unchanged.
             Select Case strOldUnits
                 Case "inch"
                     Select Case strNewUnits
                         Case "inch"
-                            Exit Select
                         Case "mil"
                             dblValue *= 1000
-                            Exit Select
                         Case "mm"
                             dblValue *= 25.4
-                            Exit Select
                         Case "cm"
                             dblValue *= 2.54
-                            Exit Select
                     End Select
                 Case "mil"
                     Select Case strNewUnits
                         Case "inch"
                             dblValue /= 1000
-                            Exit Select
                         Case "mil"
-                            Exit Select
                         Case "mm"
                             dblValue *= 0.0254
-                            Exit Select
                         Case "cm"
                             dblValue *= 0.00254
-                            Exit Select
                     End Select
                 Case "mm"
                     Select Case strNewUnits
                         Case "inch"
                             dblValue /= 25.4
-                            Exit Select
                         Case "mil"
                             dblValue /= 0.0254
-                            Exit Select
                         Case "mm"
-                            Exit Select
                         Case "cm"
                             dblValue /= 10
-                            Exit Select
                     End Select
                 Case "cm"
                     Select Case strNewUnits
                         Case "inch"
                             dblValue /= 2.54
-                            Exit Select
                         Case "mil"
                             dblValue /= 0.00254
-                            Exit Select
                         Case "mm"
                             dblValue *= 10
-                            Exit Select
                         Case "cm"
-                            Exit Select
                     End Select
             End Select
         Catch ex As Exception
@@ -375,7 +359,7 @@ Public Class Selection
         End Try
         ' Always eight decimals with "." as separator. For example, 1 inch to mm gives
         ' "25.40000000".
-        Return dblValue.ToString("F8".ToString(), CultureInfo.InvariantCulture)
+        Return dblValue.ToString("F8", CultureInfo.InvariantCulture)
     End Function
 
     Public Shared Sub SelectComponentByRef(o As CAMObject, refDes As String)
@@ -383,7 +367,6 @@ Public Class Selection
     End Sub
 
     Public Shared Function GetSelectedElementCounts(o As CAMObject) As Integer
-        Dim result As Integer = o.CAM.GetSelectionElementCounts()
-        Return result
+        Return o.CAM.GetSelectionElementCounts()
     End Function
 End Class
