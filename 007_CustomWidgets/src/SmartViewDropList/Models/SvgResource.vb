@@ -23,13 +23,9 @@ Public Class SvgResource
     ''' bytes must not be Nothing, or the MemoryStream constructor throws ArgumentNullException.
     ''' </summary>
     Public Shared Function BytesToDrawingImage(bytes As Byte()) As DrawingImage
-        Dim result As DrawingImage
-
         Using stream As New MemoryStream(bytes)
-            result = SvgReader.Load(stream)
+            Return SvgReader.Load(stream)
         End Using
-
-        Return result
     End Function
 
 End Class
