@@ -77,25 +77,25 @@ Public Class WindowsRearrangeUtil
             ' False, true : pour rentrer dans le focus
             ' True,false : rester topmost
 
-            Dim CAMproductId As IntPtr
+            Dim camWindowHandle As IntPtr
             ' Get the process and its main window handle
             Dim p As Process = Process.GetProcessById(processId)
             ' GetProcessById throws if the process is not running. MainWindowHandle is zero when
             ' the process has no main window.
-            CAMproductId = p.MainWindowHandle
+            camWindowHandle = p.MainWindowHandle
 
             ' If the handle is zero (this may be the case if the window isn't open yet), try to find it in another way
-            If CAMproductId = IntPtr.Zero Then
+            If camWindowHandle = IntPtr.Zero Then
                 ' Takes the first top-level window owned by the process, visible or not. The
                 ' lambda stores the handle through the captured variable.
                 EnumWindows(Function(wnd, lParam)
 
-                                Dim p_ischild As Integer
-                                GetWindowThreadProcessId(wnd, p_ischild)
+                                Dim windowProcessId As Integer
+                                GetWindowThreadProcessId(wnd, windowProcessId)
 
-                                If p_ischild = processId Then
+                                If windowProcessId = processId Then
                                     ' we found the window handle
-                                    CAMproductId = wnd
+                                    camWindowHandle = wnd
                                     ' Returning False stops the enumeration at this window.
                                     Return False
                                 End If
@@ -103,17 +103,17 @@ Public Class WindowsRearrangeUtil
                             End Function, IntPtr.Zero)
 
                 ' If the handle is still zero, return an error
-                If CAMproductId = IntPtr.Zero Then
+                If camWindowHandle = IntPtr.Zero Then
                     Throw New Exception("Could not find the main window of the process.")
                 End If
             End If
 
             ' Resize the window
-            ShowWindow(CAMproductId, SW_RESTORE)
+            ShowWindow(camWindowHandle, SW_RESTORE)
             ' Raising to topmost and then dropping the flag leaves the window in front of others
             ' without keeping it pinned.
-            SetWindowPos(CAMproductId, HWND_TOPMOST, newX, newY, newWidth, newHeight, SWP_SHOWWINDOW)
-            SetWindowPos(CAMproductId, HWND_NOTOPMOST, newX, newY, newWidth, newHeight, SWP_SHOWWINDOW)
+            SetWindowPos(camWindowHandle, HWND_TOPMOST, newX, newY, newWidth, newHeight, SWP_SHOWWINDOW)
+            SetWindowPos(camWindowHandle, HWND_NOTOPMOST, newX, newY, newWidth, newHeight, SWP_SHOWWINDOW)
         End If
     End Sub
 
@@ -121,35 +121,35 @@ Public Class WindowsRearrangeUtil
     Public Shared Sub SetCAMProductWindowAbsolutePosition(ByVal processId As Integer, ByVal left As Integer, ByVal top As Integer, ByVal width As Integer, ByVal height As Integer)
         ' Same lookup as RearrangeCAMProduct, but a missing window returns quietly instead of
         ' throwing.
-        Dim CAMproductId As IntPtr
+        Dim camWindowHandle As IntPtr
         ' Get the process and its main window handle
         Dim proc As Process = Process.GetProcessById(processId)
-        CAMproductId = proc.MainWindowHandle
+        camWindowHandle = proc.MainWindowHandle
 
         ' If the handle is zero (this may be the case if the window isn't open yet), try to find it in another way
-        If CAMproductId = IntPtr.Zero Then
+        If camWindowHandle = IntPtr.Zero Then
             EnumWindows(Function(wnd, lParam)
 
-                            Dim p_ischild As Integer
-                            GetWindowThreadProcessId(wnd, p_ischild)
+                            Dim windowProcessId As Integer
+                            GetWindowThreadProcessId(wnd, windowProcessId)
 
-                            If p_ischild = processId Then
+                            If windowProcessId = processId Then
                                 ' we found the window handle
-                                CAMproductId = wnd
+                                camWindowHandle = wnd
                                 Return False
                             End If
 
                             Return True
                         End Function, IntPtr.Zero)
-            If CAMproductId = IntPtr.Zero Then
+            If camWindowHandle = IntPtr.Zero Then
                 Return
             End If
         End If
 
         ' Set the absolute position (with no impact on Z position)
-        ShowWindow(CAMproductId, SW_RESTORE)
-        SetWindowPos(CAMproductId, HWND_TOPMOST, left, top, width, height, SWP_SHOWWINDOW)
-        SetWindowPos(CAMproductId, HWND_NOTOPMOST, left, top, width, height, SWP_SHOWWINDOW)
+        ShowWindow(camWindowHandle, SW_RESTORE)
+        SetWindowPos(camWindowHandle, HWND_TOPMOST, left, top, width, height, SWP_SHOWWINDOW)
+        SetWindowPos(camWindowHandle, HWND_NOTOPMOST, left, top, width, height, SWP_SHOWWINDOW)
     End Sub
 
     ''' <summary>
