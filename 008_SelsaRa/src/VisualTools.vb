@@ -49,16 +49,16 @@ Public Class VisualTools
         Else
             Dim i As Integer = 0
             ' The upper bound is inclusive. With no children it is -1 and the loop does not run.
-            Dim intChildCount As Integer = VisualTreeHelper.GetChildrenCount(parent) - 1
-            Do While i <= intChildCount
+            Dim lastIndex As Integer = VisualTreeHelper.GetChildrenCount(parent) - 1
+            Do While i <= lastIndex
                 Dim child As DependencyObject = VisualTreeHelper.GetChild(parent, i)
                 Dim result As T = TryCast(child, T)
                 If result IsNot Nothing Then
                     Return result
                 Else
-                    Dim result2 As T = FindVisualChild(Of T)(child)
-                    If result2 IsNot Nothing Then
-                        Return result2
+                    Dim descendant As T = FindVisualChild(Of T)(child)
+                    If descendant IsNot Nothing Then
+                        Return descendant
                     End If
                 End If
                 i += 1
@@ -163,18 +163,18 @@ Public Class VisualTools
             Dim screen_X As Integer
             Dim screen_Y As Integer
 
-            Dim ar As WindowsRearrangeUtil.IntPoint
-            If WindowsRearrangeUtil.GetCursorPos(ar) Then
+            Dim cursorPosition As WindowsRearrangeUtil.IntPoint
+            If WindowsRearrangeUtil.GetCursorPos(cursorPosition) Then
 
 
-                Dim ScreenDx = Forms.Screen.FromPoint(New System.Drawing.Point(ar.X, ar.Y))
-                screen_X = ScreenDx.WorkingArea.X
-                screen_Y = ScreenDx.WorkingArea.Y
-                screen_Width = ScreenDx.WorkingArea.Width
-                screen_Height = ScreenDx.WorkingArea.Height
+                Dim cursorScreen = Forms.Screen.FromPoint(New System.Drawing.Point(cursorPosition.X, cursorPosition.Y))
+                screen_X = cursorScreen.WorkingArea.X
+                screen_Y = cursorScreen.WorkingArea.Y
+                screen_Width = cursorScreen.WorkingArea.Width
+                screen_Height = cursorScreen.WorkingArea.Height
 
                 Dim camRatio As Double = 0.7
-                Dim report As Double = 0.3
+                Dim reportRatio As Double = 0.3
 
                 Select Case arParameter
                     Case "1" ' Left
@@ -184,7 +184,7 @@ Public Class VisualTools
                         ' Width 384, while "2" gives Left 896 and Width 384.
                         mainWindow.Left = screen_X / DPI_xaml_X
                         mainWindow.Top = screen_Y / DPI_xaml_Y
-                        mainWindow.Width = (screen_Width * report) / DPI_xaml_X
+                        mainWindow.Width = (screen_Width * reportRatio) / DPI_xaml_X
                         mainWindow.Height = screen_Height / DPI_xaml_Y
 
                     Case "2" ' right
@@ -193,7 +193,7 @@ Public Class VisualTools
 
                         mainWindow.Left = (screen_X + screen_Width * camRatio) / DPI_xaml_X
                         mainWindow.Top = screen_Y / DPI_xaml_Y
-                        mainWindow.Width = (screen_Width * report) / DPI_xaml_X
+                        mainWindow.Width = (screen_Width * reportRatio) / DPI_xaml_X
                         mainWindow.Height = screen_Height / DPI_xaml_Y
 
                 End Select
