@@ -166,8 +166,8 @@ Public Class DropDownButton
         ' Focus coming from another DropDownButton takes over its open state. That button closes
         ' itself on losing focus, so the open menu moves along.
         If e.OldFocus IsNot Nothing AndAlso TypeOf e.OldFocus Is DropDownButton Then
-            Dim i As DropDownButton = e.OldFocus
-            IsSubmenuOpen = i.IsSubmenuOpen
+            Dim previousButton As DropDownButton = e.OldFocus
+            IsSubmenuOpen = previousButton.IsSubmenuOpen
         End If
         MyBase.OnPreviewGotKeyboardFocus(e)
     End Sub
@@ -198,13 +198,13 @@ Public Class DropDownButton
 
         If TypeOf focusedElement Is DropDownButton Then
 
-            Dim f As DropDownButton = CType(focusedElement, DropDownButton)
-            If f Is Me Then
+            Dim focusedButton As DropDownButton = CType(focusedElement, DropDownButton)
+            If focusedButton Is Me Then
 
             Else
-                If f.IsSubmenuOpen Then
+                If focusedButton.IsSubmenuOpen Then
                     Keyboard.Focus(Me)
-                    FocusManager.SetFocusedElement(FocusManager.GetFocusScope(f), Me)
+                    FocusManager.SetFocusedElement(FocusManager.GetFocusScope(focusedButton), Me)
 
                 End If
 

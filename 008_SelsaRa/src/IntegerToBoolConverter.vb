@@ -8,14 +8,14 @@ Imports System.Windows.Data
 Public Class IntegerToBoolConverter
     Implements IValueConverter
 
-    Private bValue As Integer
+    Private boundValue As Integer
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-        bValue = CInt(value)
+        boundValue = CInt(value)
 
         ' A parameter written in XAML arrives as text, so "2" converts to 2.
         Dim paramInt As Integer = CInt(parameter)
 
-        If bValue = paramInt Then
+        If boundValue = paramInt Then
             Return True
         Else
             Return False

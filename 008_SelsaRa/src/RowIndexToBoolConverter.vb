@@ -13,9 +13,9 @@ Public Class RowIndexToBoolConverter
                             culture As CultureInfo) As Object Implements IMultiValueConverter.Convert
         Dim retVal As Boolean = False
 
-        Dim DepIndex As DataGridRow = CType(values.Last, DataGridRow)
+        Dim row As DataGridRow = CType(values.Last, DataGridRow)
         ' This is the row's position in the grid's items.
-        Dim curindex As Integer = DepIndex.GetIndex
+        Dim curindex As Integer = row.GetIndex
 
         If True = TypeOf (values.First) Is IEnumerable(Of Integer) Then
             Dim lstIndexes As IEnumerable(Of Integer) = CType(values.First, IEnumerable(Of Integer))
