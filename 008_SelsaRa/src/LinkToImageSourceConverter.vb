@@ -51,7 +51,7 @@ Public Class LinkToImageSourceConverter
 
     Public Function DownloadWebImage(uri As Uri, timeout As Integer) As BitmapImage
         Dim imageData As Byte() = Nothing
-        Dim newImage As Object = Nothing
+        Dim newImage As BitmapImage = Nothing
         Using wc As New ImageWebClient With {.Timeout = timeout}
 
             ' These settings apply to the whole process. Every later request in the application is
@@ -75,7 +75,7 @@ Public Class LinkToImageSourceConverter
                 newImage = MemoryStreamToImageBitmap(imageStream)
             End Using
         End If
-        Return CType(newImage, BitmapImage)
+        Return newImage
     End Function
 
     Private Function MemoryStreamToImageBitmap(ByVal stream As Stream) As BitmapImage

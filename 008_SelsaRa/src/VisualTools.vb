@@ -67,14 +67,13 @@ Public Class VisualTools
         End If
     End Function
     Public Shared Sub TxtBoxDoubleFloating_PreviewTextInput(sender As TextBox, e As TextCompositionEventArgs)
-        Dim myTextBox As TextBox = DirectCast(sender, TextBox)
         'Prevent input of local format separator for decimals
         If e.Text.Equals(",") Then
             e.Handled = True
             Exit Sub
         End If
 
-        If Not IsTextAllowed(myTextBox, e.Text) Then
+        If Not IsTextAllowed(sender, e.Text) Then
             e.Handled = True
         End If
     End Sub
@@ -83,7 +82,7 @@ Public Class VisualTools
         If e.DataObject.GetDataPresent(DataFormats.Text) Then
             Dim text As String = CStr(e.DataObject.GetData(DataFormats.Text))
             Dim parsed As Double
-            If Not IsTextAllowed(DirectCast(sender, TextBox), text) Then
+            If Not IsTextAllowed(sender, text) Then
                 ' Paste operation is not allowed -> Cancel command.
                 e.CancelCommand()
                 Exit Sub
