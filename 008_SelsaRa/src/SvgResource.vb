@@ -35,8 +35,7 @@ Public Class SvgResource
         ' The stream is disposed when this block ends, so SvgReader.Load must finish reading
         ' before it returns. A Nothing array throws from the MemoryStream constructor.
         Using stream = New MemoryStream(bytes)
-            Dim vectorImage As DrawingImage = Svg2Xaml.SvgReader.Load(stream)
-            Return vectorImage
+            Return Svg2Xaml.SvgReader.Load(stream)
         End Using
     End Function
 

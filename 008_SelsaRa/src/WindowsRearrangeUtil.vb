@@ -57,8 +57,7 @@ Public Class WindowsRearrangeUtil
         Dim cursorPosition As IntPoint
         ' The screen is picked under the mouse cursor. If the position cannot be read, nothing is
         ' moved and no error is raised.
-        Dim result As Boolean = GetCursorPos(cursorPosition)
-        If result Then
+        If GetCursorPos(cursorPosition) Then
 
             Dim screenOjb = Screen.FromPoint(New System.Drawing.Point(cursorPosition.X, cursorPosition.Y))
             Dim screen_X = screenOjb.WorkingArea.X
