@@ -395,8 +395,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.TopComponent].Type != "CMU")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.TopComponent, "CMU");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.TopComponent].Color != 10)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopComponent, 10);
+                    if (layerInfo[CurrentModel.LayerNumbers.TopComponent].Color != (int)Layer.Color.LightGreen)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopComponent, (int)Layer.Color.LightGreen);
 
                     if (!CurrentModel.OdbPP && layerInfo[CurrentModel.LayerNumbers.TopComponent].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.TopComponent, false);
@@ -405,7 +405,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.TopComponent, "TopComponents");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.TopComponent, "CMU");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopComponent, 10);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopComponent, (int)Layer.Color.LightGreen);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.TopComponent, false);
                 }
             }
@@ -420,8 +420,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.BottomComponent].Type != "CML")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomComponent, "CML");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.BottomComponent].Color != 10)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomComponent, 10);
+                    if (layerInfo[CurrentModel.LayerNumbers.BottomComponent].Color != (int)Layer.Color.LightGreen)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomComponent, (int)Layer.Color.LightGreen);
 
                     if (!CurrentModel.OdbPP && layerInfo[CurrentModel.LayerNumbers.BottomComponent].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.BottomComponent, false);
@@ -431,7 +431,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.BottomComponent, "BottomComponents");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomComponent, "CML");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomComponent, 10);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomComponent, (int)Layer.Color.LightGreen);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.BottomComponent, false);
                 }
 
@@ -447,8 +447,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.TopVisible].Type != "NFL")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.TopVisible, "NFL");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.TopVisible].Color != 10)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopVisible, 10);
+                    if (layerInfo[CurrentModel.LayerNumbers.TopVisible].Color != (int)Layer.Color.LightGreen)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopVisible, (int)Layer.Color.LightGreen);
 
                     if (!layerInfo[CurrentModel.LayerNumbers.TopVisible].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.TopVisible, true);
@@ -458,7 +458,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.TopVisible, "TopVisibleComponents");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.TopVisible, "NFL");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopVisible, 10);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopVisible, (int)Layer.Color.LightGreen);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.TopVisible, true);
                 }
             }
@@ -473,8 +473,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.BottomVisible].Type != "NFL")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomVisible, "NFL");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.BottomVisible].Color != 10)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomVisible, 10);
+                    if (layerInfo[CurrentModel.LayerNumbers.BottomVisible].Color != (int)Layer.Color.LightGreen)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomVisible, (int)Layer.Color.LightGreen);
 
                     if (!layerInfo[CurrentModel.LayerNumbers.BottomVisible].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.BottomVisible, true);
@@ -483,7 +483,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.BottomVisible, "BottomVisibleComponents");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomVisible, "NFL");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomVisible, 10);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomVisible, (int)Layer.Color.LightGreen);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.BottomVisible, true);
                 }
             }
@@ -498,8 +498,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.TopHighlight].Type != "NFL")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.TopHighlight, "NFL");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.TopHighlight].Color != 14)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopHighlight, 14);
+                    if (layerInfo[CurrentModel.LayerNumbers.TopHighlight].Color != (int)Layer.Color.Yellow)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopHighlight, (int)Layer.Color.Yellow);
 
                     if (!layerInfo[CurrentModel.LayerNumbers.TopHighlight].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.TopHighlight, true);
@@ -508,7 +508,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.TopHighlight, "TopSelectedComponents");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.TopHighlight, "NFL");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopHighlight, 14);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.TopHighlight, (int)Layer.Color.Yellow);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.TopHighlight, true);
                 }
             }
@@ -523,8 +523,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.BottomHighlight].Type != "NFL")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, "NFL");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.BottomHighlight].Color != 14)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, 14);
+                    if (layerInfo[CurrentModel.LayerNumbers.BottomHighlight].Color != (int)Layer.Color.Yellow)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, (int)Layer.Color.Yellow);
 
                     if (!layerInfo[CurrentModel.LayerNumbers.BottomHighlight].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, true);
@@ -533,7 +533,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, "BottomSelectedComponents");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, "NFL");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, 14);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, (int)Layer.Color.Yellow);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.BottomHighlight, true);
                 }
             }
@@ -550,8 +550,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.ViewDescriptionBg].Type != "NFL")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, "NFL");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.ViewDescriptionBg].Color != 4)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, 4);
+                    if (layerInfo[CurrentModel.LayerNumbers.ViewDescriptionBg].Color != (int)Layer.Color.DarkRed)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, (int)Layer.Color.DarkRed);
 
                     if (!layerInfo[CurrentModel.LayerNumbers.ViewDescriptionBg].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, true);
@@ -560,7 +560,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, "ViewDescription - Background");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, "NFL");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, 4);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, (int)Layer.Color.DarkRed);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionBg, true);
                 }
             }
@@ -575,8 +575,8 @@ namespace TELLERAConnectorLibrary
                     if (layerInfo[CurrentModel.LayerNumbers.ViewDescriptionText].Type != "NFL")
                         Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, "NFL");
 
-                    if (layerInfo[CurrentModel.LayerNumbers.ViewDescriptionText].Color != 14)
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, 14);
+                    if (layerInfo[CurrentModel.LayerNumbers.ViewDescriptionText].Color != (int)Layer.Color.Yellow)
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, (int)Layer.Color.Yellow);
 
                     if (!layerInfo[CurrentModel.LayerNumbers.ViewDescriptionText].Visible)
                         Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, true);
@@ -585,7 +585,7 @@ namespace TELLERAConnectorLibrary
                 {
                     Layer.SetName(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, "ViewDescription - Text");
                     Layer.SetTypeName(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, "NFL");
-                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, 14);
+                    Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, (int)Layer.Color.Yellow);
                     Layer.SetVisibility(CAMObject, CurrentModel.LayerNumbers.ViewDescriptionText, true);
                 }
             }
@@ -608,13 +608,13 @@ namespace TELLERAConnectorLibrary
             {
                 if (layerInfo.ContainsKey(CurrentModel.LayerNumbers.BorderOutline))
                 {
-                    if (layerInfo[CurrentModel.LayerNumbers.BorderOutline].Color != 8)
+                    if (layerInfo[CurrentModel.LayerNumbers.BorderOutline].Color != (int)Layer.Color.LightGray)
                     {
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BorderOutline, 8);
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BorderOutline, (int)Layer.Color.LightGray);
                     }
                     else
                     {
-                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BorderOutline, 8);
+                        Layer.SetColor(CAMObject, CurrentModel.LayerNumbers.BorderOutline, (int)Layer.Color.LightGray);
                     }
                 }
             }

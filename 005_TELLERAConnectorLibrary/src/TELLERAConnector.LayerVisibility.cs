@@ -449,9 +449,8 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                // Layers of the same role share one colour index in dark view. The index value is
-                // left as given.
-                Layer.SetColor(CAMObject, layerNumber, 10);
+                // Layers of the same role share one colour in dark view.
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGreen);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomVisible;
@@ -461,7 +460,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 10);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGreen);
             }
 
             layerNumber = CurrentModel.LayerNumbers.TopHighlight;
@@ -471,7 +470,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 14);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.Yellow);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomHighlight;
@@ -481,7 +480,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 14);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.Yellow);
             }
 
             layerNumber = CurrentModel.LayerNumbers.TopCopperPaste;
@@ -491,7 +490,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 7);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.DarkGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomCopperPaste;
@@ -501,7 +500,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 7);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.DarkGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.TopSilkScreen;
@@ -511,7 +510,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 8);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomSilkScreen;
@@ -521,7 +520,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 8);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BorderOutline;
@@ -531,7 +530,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 8);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.ViewDescriptionBg;
@@ -541,7 +540,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 4);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.DarkRed);
             }
 
             layerNumber = CurrentModel.LayerNumbers.ViewDescriptionText;
@@ -551,7 +550,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 14);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.Yellow);
             }
 
             Layer.MakeOnlyVisible(CAMObject, String.Join(",", visibleLayers));

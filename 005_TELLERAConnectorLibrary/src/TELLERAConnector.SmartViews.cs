@@ -53,7 +53,7 @@ namespace TELLERAConnectorLibrary
             Layer.SetCurrent(CAMObject, GetViewDescriptionBgLayerNumber());
             Layer.SetVisibility(CAMObject, GetViewDescriptionBgLayerNumber(), true);
             Layer.SetName(CAMObject, GetViewDescriptionBgLayerNumber(), "ViewDescription - Background");
-            Layer.SetColor(CAMObject, GetViewDescriptionBgLayerNumber(), 4);
+            Layer.SetColor(CAMObject, GetViewDescriptionBgLayerNumber(), (int)Layer.Color.DarkRed);
 
             // The band height is a quarter of the drawing width. For a width of 100, height is 25:
             // the frame spans from Y1 + 12.5 to Y1 + 37.5, and the text is centred at Y1 + 25,
@@ -82,7 +82,7 @@ namespace TELLERAConnectorLibrary
             Layer.SetCurrent(CAMObject, GetViewDescriptionTextLayerNumber());
             Layer.SetVisibility(CAMObject, GetViewDescriptionTextLayerNumber(), true);
             Layer.SetName(CAMObject, GetViewDescriptionTextLayerNumber(), "ViewDescription - Text");
-            Layer.SetColor(CAMObject, GetViewDescriptionTextLayerNumber(), 14);
+            Layer.SetColor(CAMObject, GetViewDescriptionTextLayerNumber(), (int)Layer.Color.Yellow);
 
             // The text size is given in model units, so the display units are switched for the
             // insert and then restored.
