@@ -454,7 +454,7 @@ namespace TELLERAConnectorLibrary
                 Selection.SelectClosest(CAMObject, "New", xMark, yMark, false, false, CurrentModel.Units);
                 var selectionProperties = Selection.ExtractPropertiesFromSelected(CAMObject, CurrentModel.Units);
                 Tool.DragCrosshair(CAMObject, true);
-                Tool.ShowMarker(CAMObject, selectionProperties.CenterX.ToString(), selectionProperties.CenterY.ToString(), CurrentModel.Units);
+                Tool.ShowMarker(CAMObject, selectionProperties.CenterX, selectionProperties.CenterY, CurrentModel.Units);
             }
         }
 

@@ -473,16 +473,16 @@ namespace TELLERAConnectorLibrary
                     // Selects the master cell box moved down-left by 1 mm in model units. The
                     // centre of what gets selected then places the single-board area, keeping the
                     // cell's width and height.
-                    Selection.SelectEX(CAMObject, "New", (double)(double)gridResult.MasterCell.BoundingBox.X -
+                    Selection.SelectEX(CAMObject, "New", (double)gridResult.MasterCell.BoundingBox.X -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units),
-                        (double)(double)gridResult.MasterCell.BoundingBox.Y -
+                        (double)gridResult.MasterCell.BoundingBox.Y -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units),
-                        (double)(double)gridResult.MasterCell.BoundingBox.X -
+                        (double)gridResult.MasterCell.BoundingBox.X -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units) +
-                        (double)(double)gridResult.MasterCell.BoundingBox.Width,
-                        (double)(double)gridResult.MasterCell.BoundingBox.Y -
+                        (double)gridResult.MasterCell.BoundingBox.Width,
+                        (double)gridResult.MasterCell.BoundingBox.Y -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units) +
-                        (double)(double)gridResult.MasterCell.BoundingBox.Height, CurrentModel.Units);
+                        (double)gridResult.MasterCell.BoundingBox.Height, CurrentModel.Units);
 
                     var props = Selection.ExtractPropertiesFromSelected(CAMObject, CurrentModel.Units);
 
