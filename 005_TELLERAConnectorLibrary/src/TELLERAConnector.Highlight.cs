@@ -371,8 +371,8 @@ namespace TELLERAConnectorLibrary
         }
 
         /// Este método gestiona los componentes que deben estar resaltados en el PCB según el array de "components" del model, busca en la lista
-        /// de "PCBHightlightedRefDes", y vacía la lista de componentes que están en "PCBHightlightedRefDes", en otra lista de nombre "toRemove"
-        /// que está vacía al comienzo, al final del método, los componentes de la capa "toRemove" se escriben en "PCBHightlightedRefDes" para que
+        /// de "PCBHightlightedRefDes", y vacía la lista de componentes que están en "PCBHightlightedRefDes", en otra lista de nombre "toAdd"
+        /// que está vacía al comienzo, al final del método, los componentes de la capa "toAdd" se escriben en "PCBHightlightedRefDes" para que
         /// al próximo trigger, puedan encontrarlo y borrarlo de la imagen, ya que si ya no están visibles, no se borran; y se copian normalmente
         /// los componentes visibles a resaltar, en la imagen de la aplicación y en la lista de "PCBHightlightedRefDes"
         public void HighlightMultipleComponentsTrigger(HashSet<string> newSet, Action<string, string, string> logCallback = null)
@@ -398,13 +398,13 @@ namespace TELLERAConnectorLibrary
                 {
                     //Calcular los elementos a añadidos --> 20 + 3 * (X - Y)
                     //Calcular los elementos a remover --> 4 + 3 * (Y - X)
-                    var toRemove = new HashSet<string>(newSet.Except(PCBHightlightedRefDes));
+                    var toAdd = new HashSet<string>(newSet.Except(PCBHightlightedRefDes));
                     var toDelete = new HashSet<string>(PCBHightlightedRefDes.Except(newSet));
 
                     // These are estimated operation counts. With 10 requested, 2 new and 3
                     // dropped, an incremental update costs 26 + 13 = 39 and a rebuild costs 32, so
                     // the rebuild is chosen.
-                    var addSetCount = 20 + 3 * (toRemove.Count);
+                    var addSetCount = 20 + 3 * (toAdd.Count);
                     var removeSetCount = 4 + 3 * (toDelete.Count);
                     var replicateLayerCount = 2 + (newSet.Count * 3);
 
@@ -429,7 +429,7 @@ namespace TELLERAConnectorLibrary
                         logCallback?.Invoke("DEBUG", "HighlightMultipleComponentsTrigger RemoveHighlightElementsOnPCB", "Elapsed Time: " + this.reloj.ElapsedMilliseconds + "ms");
 
                         this.reloj.Restart();
-                        this.AddHighlightElementsOnPCB(toRemove, logCallback);
+                        this.AddHighlightElementsOnPCB(toAdd, logCallback);
                         this.reloj.Stop();
                         logCallback?.Invoke("DEBUG", "HighlightMultipleComponentsTrigger AddHighlightElementsOnPCB", "Elapsed Time: " + this.reloj.ElapsedMilliseconds + "ms");
 
@@ -438,7 +438,7 @@ namespace TELLERAConnectorLibrary
                     // After either branch, this bookkeeping leaves PCBHightlightedRefDes equal to
                     // newSet.
                     this.PCBHightlightedRefDes.ExceptWith(toDelete);
-                    this.PCBHightlightedRefDes.UnionWith(toRemove);
+                    this.PCBHightlightedRefDes.UnionWith(toAdd);
                 }
             }
             catch (Exception ex)

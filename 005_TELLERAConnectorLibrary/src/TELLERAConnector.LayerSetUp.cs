@@ -32,9 +32,9 @@ namespace TELLERAConnectorLibrary
 
                 int scCount = tempScs.Count;
                 List<SmartComponent> camComponents = new List<SmartComponent>(scCount);
-                List<SmartComponent> seamComponents = new List<SmartComponent>(scCount);
+                List<SmartComponent> spotComponents = new List<SmartComponent>(scCount);
                 List<SmartComponent> camBottomComponents = new List<SmartComponent>(scCount);
-                List<SmartComponent> seamBottomComponents = new List<SmartComponent>(scCount);
+                List<SmartComponent> spotBottomComponents = new List<SmartComponent>(scCount);
                 // Components are split by side and by kind. ISide 1 is top and -1 is bottom; any
                 // other value is dropped. CAM components are drawn as pads plus outlines, the
                 // others as spots, so each kind needs its own selection call.
@@ -45,7 +45,7 @@ namespace TELLERAConnectorLibrary
                     {
                         if (!sc.IsCAMComponent)
                         {
-                            seamComponents.Add(sc);
+                            spotComponents.Add(sc);
                         }
                         else
                         {
@@ -56,7 +56,7 @@ namespace TELLERAConnectorLibrary
                     {
                         if (!sc.IsCAMComponent)
                         {
-                            seamBottomComponents.Add(sc);
+                            spotBottomComponents.Add(sc);
                         }
                         else
                         {
@@ -85,9 +85,9 @@ namespace TELLERAConnectorLibrary
                     SelectPadComponentsFromCurrentLayer(camComponents, false);
                     SelectComponentsFromCurrentLayer(camComponents, false);
                 }
-                if (seamComponents.Count != 0)
+                if (spotComponents.Count != 0)
                 {
-                    SelectSpotsFromCurrentLayer(seamComponents, false);
+                    SelectSpotsFromCurrentLayer(spotComponents, false);
                 }
                 if (!topVisible)
                 {
@@ -108,9 +108,9 @@ namespace TELLERAConnectorLibrary
                     SelectPadComponentsFromCurrentLayer(camBottomComponents, false);
                     SelectComponentsFromCurrentLayer(camBottomComponents, false);
                 }
-                if (seamBottomComponents.Count != 0)
+                if (spotBottomComponents.Count != 0)
                 {
-                    SelectSpotsFromCurrentLayer(seamBottomComponents, false);
+                    SelectSpotsFromCurrentLayer(spotBottomComponents, false);
                 }
                 if (!bottomVisible)
                 {

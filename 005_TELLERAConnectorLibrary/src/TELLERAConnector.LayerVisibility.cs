@@ -880,7 +880,7 @@ namespace TELLERAConnectorLibrary
             double centerX = 0.0;
             double centerY = 0.0;
 
-            int layer_top = GetHighlightedPadLayerNumber();
+            int highlightedPadLayer = GetHighlightedPadLayerNumber();
 
             if (Selection.HasSomethingSelected(CAMObject))
             {
@@ -903,11 +903,11 @@ namespace TELLERAConnectorLibrary
                     Tool.RemoveUnusedPackages(CAMObject);
 
                     /* La capa con el refdes en formato spot */
-                    Selection.SelectLayer(CAMObject, layer_top, "New");
+                    Selection.SelectLayer(CAMObject, highlightedPadLayer, "New");
 
                     /* Se define el layer de top con el shape que se va a convertir a componente */
-                    Layer.SetCurrent(CAMObject, layer_top + 1);
-                    Layer.SetVisibility(CAMObject, layer_top + 1, true);
+                    Layer.SetCurrent(CAMObject, highlightedPadLayer + 1);
+                    Layer.SetVisibility(CAMObject, highlightedPadLayer + 1, true);
 
                     /* Realiza la conversión del refdes seleccionado en componente manteniendo el tamaño y especificaciones del anterior */
                     ConvertPad2Component(theComponent, centerX, centerY, true, true);
@@ -935,11 +935,11 @@ namespace TELLERAConnectorLibrary
                     ZoomOnComponent(theComponent);
 
                     /* Elimina la capa selecionada y copia la pad en formato spot */
-                    Layer.Delete(CAMObject, layer_top, true);
+                    Layer.Delete(CAMObject, highlightedPadLayer, true);
 
                     // The layer's own colour is written back to it, and the layer is then hidden.
-                    Layer.SetColor(CAMObject, layer_top, Layer.GetColor(CAMObject, layer_top));
-                    Layer.SetVisibility(CAMObject, layer_top, false);
+                    Layer.SetColor(CAMObject, highlightedPadLayer, Layer.GetColor(CAMObject, highlightedPadLayer));
+                    Layer.SetVisibility(CAMObject, highlightedPadLayer, false);
                     // The selected-component layers are found by name and made visible so the new
                     // component shows.
                     Layer.SetVisibility(CAMObject, Layer.GetLayerNumberByName(CAMObject, "TopSelectedComponents"), true);

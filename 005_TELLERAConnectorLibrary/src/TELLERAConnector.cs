@@ -192,7 +192,7 @@ namespace TELLERAConnectorLibrary
             {
                 if (this.CurrentModel.SmartComponents.Count > 0)
                 {
-                    byte[] jsonBytes = GetBytesFromSerializeModel(CurrentModel);
+                    byte[] modelBytes = GetBytesFromSerializeModel(CurrentModel);
 
                     string[] strArray = new string[4];
                     for (int i = 0; i < 4; i++)
@@ -208,7 +208,7 @@ namespace TELLERAConnectorLibrary
                             fs.Write(aesAlg.IV, 0, aesAlg.IV.Length);
                             using (CryptoStream cryptoStream = new CryptoStream(fs, aesAlg.CreateEncryptor(), CryptoStreamMode.Write))
                             {
-                                cryptoStream.Write(jsonBytes, 0, jsonBytes.Length);
+                                cryptoStream.Write(modelBytes, 0, modelBytes.Length);
                             }
                             fs.Close();
                         }
@@ -218,7 +218,7 @@ namespace TELLERAConnectorLibrary
                     else
                         File.Move(newFilePath, FilePath);
                     //*Generetes Fingerprint
-                    modelFingerprint = GetSha256FromSerializeModel(jsonBytes);
+                    modelFingerprint = GetSha256FromSerializeModel(modelBytes);
                     //Exports components
                     ExportCAMComponents();
                 }
@@ -236,14 +236,14 @@ namespace TELLERAConnectorLibrary
 
         byte[] GetBytesFromSerializeModel(Object model)
         {
-            byte[] jsonBytes;
+            byte[] modelBytes;
             using (MemoryStream memoryStream = new MemoryStream())
             {
                 BinaryFormatter binaryFormatter = new BinaryFormatter();
                 binaryFormatter.Serialize(memoryStream, model);
-                jsonBytes = memoryStream.ToArray();
+                modelBytes = memoryStream.ToArray();
             }
-            return jsonBytes;
+            return modelBytes;
         }
         //Computes a fingerprint from the model
         public string GetSha256FromSerializeModel(Object model)
