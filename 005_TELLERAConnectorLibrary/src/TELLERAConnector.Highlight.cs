@@ -135,15 +135,15 @@ namespace TELLERAConnectorLibrary
                 double angle = (Math.PI * (orientation * -1)) / 180;
                 double _refValueX = pad.d_centerX - smartComponent.FirstLocation.D_LocationX;
                 double _refValueY = pad.d_centerY - smartComponent.FirstLocation.D_LocationY;
-                var newPAd = new PCBElement();
-                newPAd.refDes = pad.refDes;
-                newPAd.dCode = pad.dCode;
-                newPAd.type = pad.type;
-                newPAd.d_width = pad.d_width;
-                newPAd.d_lenght = pad.d_lenght;
-                newPAd.centerX = (Math.Cos(angle) * _refValueX - Math.Sin(angle) * _refValueY).ToString();
-                newPAd.centerY = (Math.Sin(angle) * _refValueX + Math.Cos(angle) * _refValueY).ToString();
-                pads.Add(newPAd);
+                var newPad = new PCBElement();
+                newPad.refDes = pad.refDes;
+                newPad.dCode = pad.dCode;
+                newPad.type = pad.type;
+                newPad.d_width = pad.d_width;
+                newPad.d_lenght = pad.d_lenght;
+                newPad.centerX = (Math.Cos(angle) * _refValueX - Math.Sin(angle) * _refValueY).ToString();
+                newPad.centerY = (Math.Sin(angle) * _refValueX + Math.Cos(angle) * _refValueY).ToString();
+                pads.Add(newPad);
             }
 
             //Se copian los pads y las trazas al desconocido

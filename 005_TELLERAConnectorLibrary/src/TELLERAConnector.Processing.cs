@@ -566,7 +566,7 @@ namespace TELLERAConnectorLibrary
         public void AutoIdentifySmartComponentPads(SmartComponent smartComponent)
         {
             double component_width = Utility.ConvertString2Double(smartComponent.BomElement.Width);
-            double componet_length = Utility.ConvertString2Double(smartComponent.BomElement.Lenght);
+            double component_length = Utility.ConvertString2Double(smartComponent.BomElement.Lenght);
 
             var padLayer = GetPadComponentLayer(smartComponent.PnpElement.ISide);
             var temporalPolygonLayer = GetNextAvailableLayerNumber();
@@ -574,7 +574,7 @@ namespace TELLERAConnectorLibrary
             smartComponent.Pads.Clear();
 
 
-            if ((component_width != 0) && (componet_length != 0) && (padLayer > 0))
+            if ((component_width != 0) && (component_length != 0) && (padLayer > 0))
             {
 
                 try
@@ -583,15 +583,15 @@ namespace TELLERAConnectorLibrary
                     if ((smartComponent.PnpElement.D_Orientation == 90) || (smartComponent.PnpElement.D_Orientation == 270))
                     {
                         var tmp = component_width;
-                        component_width = componet_length;
-                        componet_length = tmp;
+                        component_width = component_length;
+                        component_length = tmp;
                     }
 
 
                     var lx = smartComponent.FirstLocation.D_LocationX - (component_width / 2.0);
-                    var ly = smartComponent.FirstLocation.D_LocationY - (componet_length / 2.0);
+                    var ly = smartComponent.FirstLocation.D_LocationY - (component_length / 2.0);
                     var rx = smartComponent.FirstLocation.D_LocationX + (component_width / 2.0);
-                    var ry = smartComponent.FirstLocation.D_LocationY + (componet_length / 2.0);
+                    var ry = smartComponent.FirstLocation.D_LocationY + (component_length / 2.0);
 
                     Display.DrawFrame(CAMObject, lx, ly, rx, ry, CurrentModel.Units);
 
@@ -628,15 +628,15 @@ namespace TELLERAConnectorLibrary
                     //make an intersection of pad layer with temporal poligon layer
 
                     // If exactly the pad is inside the virtual component
-                    var Count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0, CurrentModel.Units);
+                    var count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0, CurrentModel.Units);
                     // If exactly the pad is outside the virtual component. Or whether the virtual component is smaller than the pad
-                    if ((Count == 0) || (Count == -1))
+                    if ((count == 0) || (count == -1))
                     {
                         // We increase the area of the virtual component
-                        Count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0.5, CurrentModel.Units);
+                        count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0.5, CurrentModel.Units);
                     }
                     // That there is no pad in the polygon.
-                    if ((Count == 0) || (Count == -1))
+                    if ((count == 0) || (count == -1))
                     {
                         // disabled visibility
                         Layer.RestoreLayer(CAMObject, temporalPolygonLayer + 1);
@@ -647,7 +647,7 @@ namespace TELLERAConnectorLibrary
 
                     // Only with a hit are the pads copied to the scratch layer and bound, after
                     // which conflicts are checked.
-                    if (Count > 0)
+                    if (count > 0)
                     {
                         Tool.ReplicateSelected(CAMObject, temporalPolygonLayer);
                         Layer.RestoreLayer(CAMObject, temporalPolygonLayer + 1);

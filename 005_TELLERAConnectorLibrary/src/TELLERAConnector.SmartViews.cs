@@ -257,16 +257,16 @@ namespace TELLERAConnectorLibrary
             else
                 sv = CurrentModel.ProjectSmartViews.FirstOrDefault((p) => { return string.Equals(item.Name, p.Name, StringComparison.OrdinalIgnoreCase); });
 
-            List<SmartFilterEntry> sfl = new List<SmartFilterEntry>();
+            List<SmartFilterEntry> filterList = new List<SmartFilterEntry>();
             CurrentFilterList.ForEach((f) =>
             {
-                sfl.Add(new SmartFilterEntry() { Key = f.Key, Value = f.Value });
+                filterList.Add(new SmartFilterEntry() { Key = f.Key, Value = f.Value });
             });
 
-            List<SmartFilterEntry> sf2 = new List<SmartFilterEntry>();
+            List<SmartFilterEntry> environmentList = new List<SmartFilterEntry>();
             CurrentEnvironmentList.ForEach((env) =>
             {
-                sf2.Add(new SmartFilterEntry() { Key = env.Key, Value = env.Value });
+                environmentList.Add(new SmartFilterEntry() { Key = env.Key, Value = env.Value });
             });
 
             if (isEditting)
@@ -309,8 +309,8 @@ namespace TELLERAConnectorLibrary
                     Hash = Utility.ComputeSha256Hash(item.Name + Guid.NewGuid().ToString()),
                     Name = item.Name,
                     Description = item.Description,
-                    SmartFilterList = sfl,
-                    EnvironmentSettingsList = sf2,
+                    SmartFilterList = filterList,
+                    EnvironmentSettingsList = environmentList,
                     WorkingArea = CurrentWorkingArea.Clone(),
                     Marker = Tool.IsMarkerVisible(CAMObject) ? Tool.GetMarker(CAMObject, CurrentModel.Units) : ""
                 };
@@ -426,9 +426,9 @@ namespace TELLERAConnectorLibrary
                         // templates".
                         if (fs.Length > 0)
                         {
-                            var obj = ser.Deserialize(fs) as List<SmartView>;
-                            if (obj != null)
-                                result = obj;
+                            var views = ser.Deserialize(fs) as List<SmartView>;
+                            if (views != null)
+                                result = views;
                         }
                     }
                 }
