@@ -735,7 +735,7 @@ namespace TELLERAConnectorLibrary
 
                             // Only MPNs whose first matching component has pads are converted. An
                             // error in one MPN is logged and the loop continues.
-                            if (SC != null && (SC is not null))
+                            if (SC != null)
                             {
                                 if (SC.Pads?.Count > 0)
                                 {
@@ -844,7 +844,7 @@ namespace TELLERAConnectorLibrary
 
                 // Only the option "ALL", ignoring case and surrounding spaces, shows all component
                 // visible layers.
-                ChangeComponentsVisibleLayersVisibility(selectedVisibilityOption.ToUpper().Trim().Equals("ALL") ? true : false);
+                ChangeComponentsVisibleLayersVisibility(selectedVisibilityOption.ToUpper().Trim().Equals("ALL"));
 
                 if (showProgress && progressCallback != null)
                 {
