@@ -473,16 +473,16 @@ namespace TELLERAConnectorLibrary
                     // Selects the master cell box moved down-left by 1 mm in model units. The
                     // centre of what gets selected then places the single-board area, keeping the
                     // cell's width and height.
-                    Selection.SelectEX(CAMObject, "New", (double)(double)gridResult.MasterCell.BoundingBox.X -
+                    Selection.SelectEX(CAMObject, "New", (double)gridResult.MasterCell.BoundingBox.X -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units),
-                        (double)(double)gridResult.MasterCell.BoundingBox.Y -
+                        (double)gridResult.MasterCell.BoundingBox.Y -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units),
-                        (double)(double)gridResult.MasterCell.BoundingBox.X -
+                        (double)gridResult.MasterCell.BoundingBox.X -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units) +
-                        (double)(double)gridResult.MasterCell.BoundingBox.Width,
-                        (double)(double)gridResult.MasterCell.BoundingBox.Y -
+                        (double)gridResult.MasterCell.BoundingBox.Width,
+                        (double)gridResult.MasterCell.BoundingBox.Y -
                         Utility.MeasurementUnit_ConvertValue(1.0, "mm", this.CurrentModel.Units) +
-                        (double)(double)gridResult.MasterCell.BoundingBox.Height, CurrentModel.Units);
+                        (double)gridResult.MasterCell.BoundingBox.Height, CurrentModel.Units);
 
                     var props = Selection.ExtractPropertiesFromSelected(CAMObject, CurrentModel.Units);
 
@@ -566,7 +566,7 @@ namespace TELLERAConnectorLibrary
         public void AutoIdentifySmartComponentPads(SmartComponent smartComponent)
         {
             double component_width = Utility.ConvertString2Double(smartComponent.BomElement.Width);
-            double componet_length = Utility.ConvertString2Double(smartComponent.BomElement.Lenght);
+            double component_length = Utility.ConvertString2Double(smartComponent.BomElement.Lenght);
 
             var padLayer = GetPadComponentLayer(smartComponent.PnpElement.ISide);
             var temporalPolygonLayer = GetNextAvailableLayerNumber();
@@ -574,7 +574,7 @@ namespace TELLERAConnectorLibrary
             smartComponent.Pads.Clear();
 
 
-            if ((component_width != 0) && (componet_length != 0) && (padLayer > 0))
+            if ((component_width != 0) && (component_length != 0) && (padLayer > 0))
             {
 
                 try
@@ -583,15 +583,15 @@ namespace TELLERAConnectorLibrary
                     if ((smartComponent.PnpElement.D_Orientation == 90) || (smartComponent.PnpElement.D_Orientation == 270))
                     {
                         var tmp = component_width;
-                        component_width = componet_length;
-                        componet_length = tmp;
+                        component_width = component_length;
+                        component_length = tmp;
                     }
 
 
                     var lx = smartComponent.FirstLocation.D_LocationX - (component_width / 2.0);
-                    var ly = smartComponent.FirstLocation.D_LocationY - (componet_length / 2.0);
+                    var ly = smartComponent.FirstLocation.D_LocationY - (component_length / 2.0);
                     var rx = smartComponent.FirstLocation.D_LocationX + (component_width / 2.0);
-                    var ry = smartComponent.FirstLocation.D_LocationY + (componet_length / 2.0);
+                    var ry = smartComponent.FirstLocation.D_LocationY + (component_length / 2.0);
 
                     Display.DrawFrame(CAMObject, lx, ly, rx, ry, CurrentModel.Units);
 
@@ -628,15 +628,15 @@ namespace TELLERAConnectorLibrary
                     //make an intersection of pad layer with temporal poligon layer
 
                     // If exactly the pad is inside the virtual component
-                    var Count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0, CurrentModel.Units);
+                    var count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0, CurrentModel.Units);
                     // If exactly the pad is outside the virtual component. Or whether the virtual component is smaller than the pad
-                    if ((Count == 0) || (Count == -1))
+                    if ((count == 0) || (count == -1))
                     {
                         // We increase the area of the virtual component
-                        Count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0.5, CurrentModel.Units);
+                        count = Selection.SelectByIntersection(CAMObject, padLayer, (temporalPolygonLayer + 1), 0.5, CurrentModel.Units);
                     }
                     // That there is no pad in the polygon.
-                    if ((Count == 0) || (Count == -1))
+                    if ((count == 0) || (count == -1))
                     {
                         // disabled visibility
                         Layer.RestoreLayer(CAMObject, temporalPolygonLayer + 1);
@@ -647,7 +647,7 @@ namespace TELLERAConnectorLibrary
 
                     // Only with a hit are the pads copied to the scratch layer and bound, after
                     // which conflicts are checked.
-                    if (Count > 0)
+                    if (count > 0)
                     {
                         Tool.ReplicateSelected(CAMObject, temporalPolygonLayer);
                         Layer.RestoreLayer(CAMObject, temporalPolygonLayer + 1);
@@ -735,7 +735,7 @@ namespace TELLERAConnectorLibrary
 
                             // Only MPNs whose first matching component has pads are converted. An
                             // error in one MPN is logged and the loop continues.
-                            if (SC != null && (SC is not null))
+                            if (SC != null)
                             {
                                 if (SC.Pads?.Count > 0)
                                 {
@@ -844,7 +844,7 @@ namespace TELLERAConnectorLibrary
 
                 // Only the option "ALL", ignoring case and surrounding spaces, shows all component
                 // visible layers.
-                ChangeComponentsVisibleLayersVisibility(selectedVisibilityOption.ToUpper().Trim().Equals("ALL") ? true : false);
+                ChangeComponentsVisibleLayersVisibility(selectedVisibilityOption.ToUpper().Trim().Equals("ALL"));
 
                 if (showProgress && progressCallback != null)
                 {

@@ -449,9 +449,8 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                // Layers of the same role share one colour index in dark view. The index value is
-                // left as given.
-                Layer.SetColor(CAMObject, layerNumber, 10);
+                // Layers of the same role share one colour in dark view.
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGreen);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomVisible;
@@ -461,7 +460,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 10);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGreen);
             }
 
             layerNumber = CurrentModel.LayerNumbers.TopHighlight;
@@ -471,7 +470,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 14);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.Yellow);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomHighlight;
@@ -481,7 +480,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 14);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.Yellow);
             }
 
             layerNumber = CurrentModel.LayerNumbers.TopCopperPaste;
@@ -491,7 +490,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 7);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.DarkGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomCopperPaste;
@@ -501,7 +500,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 7);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.DarkGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.TopSilkScreen;
@@ -511,7 +510,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 8);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BottomSilkScreen;
@@ -521,7 +520,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 8);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.BorderOutline;
@@ -531,7 +530,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 8);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.LightGray);
             }
 
             layerNumber = CurrentModel.LayerNumbers.ViewDescriptionBg;
@@ -541,7 +540,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 4);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.DarkRed);
             }
 
             layerNumber = CurrentModel.LayerNumbers.ViewDescriptionText;
@@ -551,7 +550,7 @@ namespace TELLERAConnectorLibrary
                 {
                     visibleLayers.Add(layerNumber.ToString());
                 }
-                Layer.SetColor(CAMObject, layerNumber, 14);
+                Layer.SetColor(CAMObject, layerNumber, (int)Layer.Color.Yellow);
             }
 
             Layer.MakeOnlyVisible(CAMObject, String.Join(",", visibleLayers));
@@ -881,7 +880,7 @@ namespace TELLERAConnectorLibrary
             double centerX = 0.0;
             double centerY = 0.0;
 
-            int layer_top = GetHighlightedPadLayerNumber();
+            int highlightedPadLayer = GetHighlightedPadLayerNumber();
 
             if (Selection.HasSomethingSelected(CAMObject))
             {
@@ -904,11 +903,11 @@ namespace TELLERAConnectorLibrary
                     Tool.RemoveUnusedPackages(CAMObject);
 
                     /* La capa con el refdes en formato spot */
-                    Selection.SelectLayer(CAMObject, layer_top, "New");
+                    Selection.SelectLayer(CAMObject, highlightedPadLayer, "New");
 
                     /* Se define el layer de top con el shape que se va a convertir a componente */
-                    Layer.SetCurrent(CAMObject, layer_top + 1);
-                    Layer.SetVisibility(CAMObject, layer_top + 1, true);
+                    Layer.SetCurrent(CAMObject, highlightedPadLayer + 1);
+                    Layer.SetVisibility(CAMObject, highlightedPadLayer + 1, true);
 
                     /* Realiza la conversión del refdes seleccionado en componente manteniendo el tamaño y especificaciones del anterior */
                     ConvertPad2Component(theComponent, centerX, centerY, true, true);
@@ -936,11 +935,11 @@ namespace TELLERAConnectorLibrary
                     ZoomOnComponent(theComponent);
 
                     /* Elimina la capa selecionada y copia la pad en formato spot */
-                    Layer.Delete(CAMObject, layer_top, true);
+                    Layer.Delete(CAMObject, highlightedPadLayer, true);
 
                     // The layer's own colour is written back to it, and the layer is then hidden.
-                    Layer.SetColor(CAMObject, layer_top, Layer.GetColor(CAMObject, layer_top));
-                    Layer.SetVisibility(CAMObject, layer_top, false);
+                    Layer.SetColor(CAMObject, highlightedPadLayer, Layer.GetColor(CAMObject, highlightedPadLayer));
+                    Layer.SetVisibility(CAMObject, highlightedPadLayer, false);
                     // The selected-component layers are found by name and made visible so the new
                     // component shows.
                     Layer.SetVisibility(CAMObject, Layer.GetLayerNumberByName(CAMObject, "TopSelectedComponents"), true);
