@@ -461,10 +461,10 @@ namespace TeldeVan.Comm.WebComm
 
             // Validation is complete. Get out the decrypted info.
 
-            wvd.VendName = Convert.ToString(encMethods.DecryptSymToString(vendData.VendName));
-            wvd.VendOrderSite = Convert.ToString(encMethods.DecryptSymToString(vendData.VendOrderSite));
-            wvd.VendDataSite = Convert.ToString(encMethods.DecryptSymToString(vendData.VendDataSite));
-            wvd.VendQuoteSite = Convert.ToString(encMethods.DecryptSymToString(vendData.VendQuoteSite));
+            wvd.VendName = encMethods.DecryptSymToString(vendData.VendName);
+            wvd.VendOrderSite = encMethods.DecryptSymToString(vendData.VendOrderSite);
+            wvd.VendDataSite = encMethods.DecryptSymToString(vendData.VendDataSite);
+            wvd.VendQuoteSite = encMethods.DecryptSymToString(vendData.VendQuoteSite);
 
             int keyLn = Convert.ToInt32(encMethods.DecryptSymToString(vendData.VendSymKeyLen));
             int ivLen = Convert.ToInt32(encMethods.DecryptSymToString(vendData.VendSymIVLen));
@@ -711,7 +711,7 @@ namespace TeldeVan.Comm.WebComm
 
                 }
 
-                string xmlData = Convert.ToString(encMethods.DecryptSymToString(encXMLData));
+                string xmlData = encMethods.DecryptSymToString(encXMLData);
 
                 return xmlData;
 
@@ -1135,15 +1135,15 @@ namespace TeldeVan.Comm.WebComm
                     stringToValidate = stringToValidate + encRulesData[j].VendorID;
                     rulesData[j].VendorID = Convert.ToInt32(encMethods.DecryptSymToString(encRulesData[j].VendorID));
                     stringToValidate = stringToValidate + encRulesData[j].RuleSetType;
-                    rulesData[j].RuleSetType = Convert.ToString(encMethods.DecryptSymToString(encRulesData[j].RuleSetType));
+                    rulesData[j].RuleSetType = encMethods.DecryptSymToString(encRulesData[j].RuleSetType);
                     stringToValidate = stringToValidate + encRulesData[j].RuleSetName;
-                    rulesData[j].RuleSetName = Convert.ToString(encMethods.DecryptSymToString(encRulesData[j].RuleSetName));
+                    rulesData[j].RuleSetName = encMethods.DecryptSymToString(encRulesData[j].RuleSetName);
                     stringToValidate = stringToValidate + encRulesData[j].MinDLLReq;
-                    rulesData[j].MinDLLReq = Convert.ToString(encMethods.DecryptSymToString(encRulesData[j].MinDLLReq));
+                    rulesData[j].MinDLLReq = encMethods.DecryptSymToString(encRulesData[j].MinDLLReq);
                     stringToValidate = stringToValidate + encRulesData[j].GeographicRegion;
-                    rulesData[j].GeographicRegion = Convert.ToString(encMethods.DecryptSymToString(encRulesData[j].GeographicRegion));
+                    rulesData[j].GeographicRegion = encMethods.DecryptSymToString(encRulesData[j].GeographicRegion);
                     stringToValidate = stringToValidate + encRulesData[j].VendorName;
-                    rulesData[j].VendorName = Convert.ToString(encMethods.DecryptSymToString(encRulesData[j].VendorName));
+                    rulesData[j].VendorName = encMethods.DecryptSymToString(encRulesData[j].VendorName);
                 }
             }
             catch (Exception e)
