@@ -333,8 +333,7 @@ namespace TeldeVan.Comm.WebComm
             ss.RequestHeaderValue = hv;
 
             // Send to server
-            JobData job = new JobData();
-            job = ss.RequestJobV2(ud);
+            JobData job = ss.RequestJobV2(ud);
 
             // Verify the hash code and get out the data
             hv = ss.RequestHeaderValue;
@@ -390,9 +389,7 @@ namespace TeldeVan.Comm.WebComm
                 throw exm;
             }
 
-            WebVendorData wvd = PrivateRequestVendorData(vendorID);
-
-            return wvd;
+            return PrivateRequestVendorData(vendorID);
         }
 
 
@@ -500,9 +497,7 @@ namespace TeldeVan.Comm.WebComm
         /// </returns>
         public WebRuleSetData[] RequestCurrentRuleSetsV2()
         {
-            WebRuleSetData[] rsd;
-            rsd = PrivateRequestCurrentRuleSetsV2();
-            return rsd;
+            return PrivateRequestCurrentRuleSetsV2();
         }
 
 
@@ -561,8 +556,7 @@ namespace TeldeVan.Comm.WebComm
 
                 // Verify the hash code.
                 int ln = Convert.ToInt32(encMethods.DecryptSymToString(hv.tokenLen));
-                bool valid = encMethods.ValidateHashCodeString(hv.token, ln, stringToChk);
-                if (!valid)
+                if (!encMethods.ValidateHashCodeString(hv.token, ln, stringToChk))
                 {
                     Exception ex = new Exception("GetRuleSets error");
                     ex.Data.Add("WebService", "The hash code returned by the web service does not validate");
@@ -587,9 +581,7 @@ namespace TeldeVan.Comm.WebComm
                 throw ex;
             }
 
-            WebEZPCBVerData rsd = PrivateRequestEZPCBQuoteVer(verVMEZ);
-
-            return rsd;
+            return PrivateRequestEZPCBQuoteVer(verVMEZ);
         }
 
 
@@ -642,9 +634,7 @@ namespace TeldeVan.Comm.WebComm
                 throw ex;
             }
 
-            string xmlData = PrivateRequestRuleSetXML(ruleSetID);
-
-            return xmlData;
+            return PrivateRequestRuleSetXML(ruleSetID);
 
         }
 
@@ -711,9 +701,7 @@ namespace TeldeVan.Comm.WebComm
 
                 }
 
-                string xmlData = encMethods.DecryptSymToString(encXMLData);
-
-                return xmlData;
+                return encMethods.DecryptSymToString(encXMLData);
 
         }
 
@@ -732,9 +720,7 @@ namespace TeldeVan.Comm.WebComm
                 throw ex;
             }
 
-            byte[] data = PrivateRequestRuleSetXMLHashCode(ruleSetID);
-
-            return data;
+            return PrivateRequestRuleSetXMLHashCode(ruleSetID);
 
         }
 
@@ -801,9 +787,7 @@ namespace TeldeVan.Comm.WebComm
             }
 
             int lenOut = Convert.ToInt32(encMethods.DecryptSymToString(xmlHash.XMLHashCodeLen));
-            byte[] dataOut = encMethods.DecryptSymToArray(xmlHash.XMLHashCode, lenOut);
-
-            return dataOut;
+            return encMethods.DecryptSymToArray(xmlHash.XMLHashCode, lenOut);
 
         }
         /// <summary>
@@ -830,9 +814,7 @@ namespace TeldeVan.Comm.WebComm
                 throw ex;
             }
 
-            string quoteData = PrivateRequestQuote(jobNumber, xmlQuoteParams);
-
-            return quoteData;
+            return PrivateRequestQuote(jobNumber, xmlQuoteParams);
 
         }
 
@@ -897,9 +879,7 @@ namespace TeldeVan.Comm.WebComm
                 throw ex;
             }
 
-            string mfgText = (encMethods.DecryptSymToString(encryptedMFGText));
-
-            return mfgText;
+            return encMethods.DecryptSymToString(encryptedMFGText);
         }
 
 
