@@ -619,9 +619,9 @@ namespace TeldeVan.Comm.WebFile
             if (parent != null)
             {
                 System.Drawing.Size parentSize = parent.Size;
-                int x = Convert.ToInt32(parentSize.Width / 2 - transferForm.Width / 2 + parent.Location.X);
+                int x = parentSize.Width / 2 - transferForm.Width / 2 + parent.Location.X;
                 if (x < 0) x = 0;
-                int y = Convert.ToInt32(parentSize.Height / 2 - transferForm.Height / 2 + parent.Location.Y);
+                int y = parentSize.Height / 2 - transferForm.Height / 2 + parent.Location.Y;
                 if (y < 0) y = 0;
                 transferForm.Location = new System.Drawing.Point(x, y);
             }
@@ -1524,7 +1524,7 @@ namespace TeldeVan.Comm.WebFile
             finally
             {
                 if (localFile != null)
-                    ((IDisposable)localFile).Dispose();
+                    localFile.Dispose();
             }
 
             bool status = true;
@@ -1781,7 +1781,7 @@ namespace TeldeVan.Comm.WebFile
             finally
             {
                 if (localFile != null)
-                    ((IDisposable)localFile).Dispose();
+                    localFile.Dispose();
             }
 
             bool status = true;
