@@ -571,8 +571,6 @@ namespace TeldeVan.Comm.WebFile
             double newChunkSize = transferRateInByesPerMillisecond * preferredTransferDuration;
             // Get a reasonable chunk size
             chunkSize = (int)Math.Min(maxRequestLength, Math.Max(0x1000, newChunkSize));
-            string.Format("Chunk size: {0}{1}", FormatFileSize(chunkSize),
-                chunkSize == maxRequestLength ? " (max)" : "");
             if (chunkSize != size)
                 return true;
             else
@@ -633,7 +631,6 @@ namespace TeldeVan.Comm.WebFile
         //***********************************************************************
         private void bkgndWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            BackgroundWorker worker = (BackgroundWorker)sender;
             WorkerArgs args = (WorkerArgs)e.Argument;
 
             if (args.direction == FileDirection.Download)
