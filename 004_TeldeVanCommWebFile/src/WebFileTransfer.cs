@@ -746,8 +746,7 @@ namespace TeldeVan.Comm.WebFile
                         throw new Exception("Returned Username/ Password do not match");
                     if (hashRequests)
                     {
-                        string str = WebFileTransfer.CalcHashString(remoteFileSize.ToString());
-                        if ((header.token == null) || (header.token != str))
+                        if ((header.token == null) || (header.token != CalcHashString(remoteFileSize.ToString())))
                             throw new Exception("Returned hash code does not match");
                     }
                     fileSizeStr = FormatFileSize(remoteFileSize);
@@ -1066,8 +1065,7 @@ namespace TeldeVan.Comm.WebFile
                         throw new Exception("Returned Username/ Password do not match");
                     if (hashRequests)
                     {
-                        string str = WebFileTransfer.CalcHashString(remoteFileSize.ToString());
-                        if ((header.token == null) || (header.token != str))
+                        if ((header.token == null) || (header.token != CalcHashString(remoteFileSize.ToString())))
                             throw new Exception("Returned hash code does not match");
                     }
                     fileSizeStr = FormatFileSize(remoteFileSize);
@@ -1433,9 +1431,8 @@ namespace TeldeVan.Comm.WebFile
                         header.password = "UploadServerFile";
                         if (hashRequests)
                         {
-                            string key = CalcHashString(args.serverDir + simpleName) +
-                                WebFileTransfer.CalcHashString(fileChunk) + WebFileTransfer.CalcHashString(offset.ToString());
-                            header.token = key;
+                            header.token = CalcHashString(args.serverDir + simpleName) +
+                                CalcHashString(fileChunk) + CalcHashString(offset.ToString());
                             header.tokenLen = header.token.Length.ToString();
                         }
                         else
@@ -1452,8 +1449,7 @@ namespace TeldeVan.Comm.WebFile
                                 startTime = DateTime.Now;
                             else if (processingChunk % 16 == 1)
                             {
-                                bool cchk = CalcAndSetChunkSize();
-                                if (cchk)
+                                if (CalcAndSetChunkSize())
                                     fileChunk = new byte[chunkSize];
                             }
                         }
@@ -1690,9 +1686,8 @@ namespace TeldeVan.Comm.WebFile
                         header.password = "UploadServerFile";
                         if (hashRequests)
                         {
-                            string key = CalcHashString(args.serverDir + simpleName) +
-                                WebFileTransfer.CalcHashString(fileChunk) + WebFileTransfer.CalcHashString(offset.ToString());
-                            header.token = key;
+                            header.token = CalcHashString(args.serverDir + simpleName) +
+                                CalcHashString(fileChunk) + CalcHashString(offset.ToString());
                             header.tokenLen = header.token.Length.ToString();
                         }
                         else
@@ -1709,8 +1704,7 @@ namespace TeldeVan.Comm.WebFile
                                 startTime = DateTime.Now;
                             else if (processingChunk % 16 == 1)
                             {
-                                bool cchk = CalcAndSetChunkSize();
-                                if (cchk)
+                                if (CalcAndSetChunkSize())
                                     fileChunk = new byte[chunkSize];
                             }
                         }
