@@ -546,7 +546,7 @@ namespace TeldeVan.Comm.WebFile
             }
             else if (size > 1024)
             {
-                if (size > 0x0f423f)
+                if (size > 999999)
                     fsize = "1.00 MB";
                 else
                     fsize = string.Format("{0:N} KB", Convert.ToDouble(size) / 1024.0);
