@@ -546,7 +546,7 @@ namespace TeldeVan.Comm.WebFile
             }
             else if (size > 1024)
             {
-                if (size > 0x0f423f)
+                if (size > 999999)
                     fsize = "1.00 MB";
                 else
                     fsize = string.Format("{0:N} KB", Convert.ToDouble(size) / 1024.0);
@@ -571,8 +571,6 @@ namespace TeldeVan.Comm.WebFile
             double newChunkSize = transferRateInByesPerMillisecond * preferredTransferDuration;
             // Get a reasonable chunk size
             chunkSize = (int)Math.Min(maxRequestLength, Math.Max(0x1000, newChunkSize));
-            string.Format("Chunk size: {0}{1}", FormatFileSize(chunkSize),
-                chunkSize == maxRequestLength ? " (max)" : "");
             if (chunkSize != size)
                 return true;
             else
@@ -619,9 +617,9 @@ namespace TeldeVan.Comm.WebFile
             if (parent != null)
             {
                 System.Drawing.Size parentSize = parent.Size;
-                int x = Convert.ToInt32(parentSize.Width / 2 - transferForm.Width / 2 + parent.Location.X);
+                int x = parentSize.Width / 2 - transferForm.Width / 2 + parent.Location.X;
                 if (x < 0) x = 0;
-                int y = Convert.ToInt32(parentSize.Height / 2 - transferForm.Height / 2 + parent.Location.Y);
+                int y = parentSize.Height / 2 - transferForm.Height / 2 + parent.Location.Y;
                 if (y < 0) y = 0;
                 transferForm.Location = new System.Drawing.Point(x, y);
             }
@@ -633,7 +631,6 @@ namespace TeldeVan.Comm.WebFile
         //***********************************************************************
         private void bkgndWorker_DoWork(object sender, DoWorkEventArgs e)
         {
-            BackgroundWorker worker = (BackgroundWorker)sender;
             WorkerArgs args = (WorkerArgs)e.Argument;
 
             if (args.direction == FileDirection.Download)
@@ -749,8 +746,7 @@ namespace TeldeVan.Comm.WebFile
                         throw new Exception("Returned Username/ Password do not match");
                     if (hashRequests)
                     {
-                        string str = WebFileTransfer.CalcHashString(remoteFileSize.ToString());
-                        if ((header.token == null) || (header.token != str))
+                        if ((header.token == null) || (header.token != CalcHashString(remoteFileSize.ToString())))
                             throw new Exception("Returned hash code does not match");
                     }
                     fileSizeStr = FormatFileSize(remoteFileSize);
@@ -1069,8 +1065,7 @@ namespace TeldeVan.Comm.WebFile
                         throw new Exception("Returned Username/ Password do not match");
                     if (hashRequests)
                     {
-                        string str = WebFileTransfer.CalcHashString(remoteFileSize.ToString());
-                        if ((header.token == null) || (header.token != str))
+                        if ((header.token == null) || (header.token != CalcHashString(remoteFileSize.ToString())))
                             throw new Exception("Returned hash code does not match");
                     }
                     fileSizeStr = FormatFileSize(remoteFileSize);
@@ -1436,9 +1431,8 @@ namespace TeldeVan.Comm.WebFile
                         header.password = "UploadServerFile";
                         if (hashRequests)
                         {
-                            string key = CalcHashString(args.serverDir + simpleName) +
-                                WebFileTransfer.CalcHashString(fileChunk) + WebFileTransfer.CalcHashString(offset.ToString());
-                            header.token = key;
+                            header.token = CalcHashString(args.serverDir + simpleName) +
+                                CalcHashString(fileChunk) + CalcHashString(offset.ToString());
                             header.tokenLen = header.token.Length.ToString();
                         }
                         else
@@ -1455,8 +1449,7 @@ namespace TeldeVan.Comm.WebFile
                                 startTime = DateTime.Now;
                             else if (processingChunk % 16 == 1)
                             {
-                                bool cchk = CalcAndSetChunkSize();
-                                if (cchk)
+                                if (CalcAndSetChunkSize())
                                     fileChunk = new byte[chunkSize];
                             }
                         }
@@ -1524,7 +1517,7 @@ namespace TeldeVan.Comm.WebFile
             finally
             {
                 if (localFile != null)
-                    ((IDisposable)localFile).Dispose();
+                    localFile.Dispose();
             }
 
             bool status = true;
@@ -1693,9 +1686,8 @@ namespace TeldeVan.Comm.WebFile
                         header.password = "UploadServerFile";
                         if (hashRequests)
                         {
-                            string key = CalcHashString(args.serverDir + simpleName) +
-                                WebFileTransfer.CalcHashString(fileChunk) + WebFileTransfer.CalcHashString(offset.ToString());
-                            header.token = key;
+                            header.token = CalcHashString(args.serverDir + simpleName) +
+                                CalcHashString(fileChunk) + CalcHashString(offset.ToString());
                             header.tokenLen = header.token.Length.ToString();
                         }
                         else
@@ -1712,8 +1704,7 @@ namespace TeldeVan.Comm.WebFile
                                 startTime = DateTime.Now;
                             else if (processingChunk % 16 == 1)
                             {
-                                bool cchk = CalcAndSetChunkSize();
-                                if (cchk)
+                                if (CalcAndSetChunkSize())
                                     fileChunk = new byte[chunkSize];
                             }
                         }
@@ -1781,7 +1772,7 @@ namespace TeldeVan.Comm.WebFile
             finally
             {
                 if (localFile != null)
-                    ((IDisposable)localFile).Dispose();
+                    localFile.Dispose();
             }
 
             bool status = true;
